@@ -102,7 +102,7 @@ Public Class CompressedFile
         End Set
     End Property
 
-    Public ReadOnly Property FileProgramNumer() As Byte
+    Public ReadOnly Property FileProgramNumer() As Short
         Get
             Return PFileProgramNr
         End Get
@@ -125,7 +125,7 @@ Public Class CompressedFile
                 buf_len = File_orig.Read(buf, 0, 4)
                 File_orig.Close()
             Catch ex As Exception
-                File_orig.Close()
+                File_orig?.Close()
                 Return res
             End Try
             If buf_len = 4 And buf(0) = &HF7 And buf(1) = &H54 And buf(2) = &H52 Then
@@ -337,7 +337,7 @@ Public Class CompressedFile
             ' returns -1.
             PEof = False
         Catch ex As Exception
-            PCompressFile.Close()
+            PCompressFile?.Close()
             PBlad = -4
             Return PBlad
         End Try
@@ -471,10 +471,10 @@ Public Class CompressedFile
         Dim tmp_s As String
 
         tmp_s = Me.CzytajSekcjeDanych(fn)
-        ' Every "GO" splits, case-sensitive and even inside words such as "CATEGORY". Chr(245)
-        ' acts as the separator, so text containing that character splits too. Empty pieces are
-        ' kept: "A GO B GO" gives "A", "B", "".
-        tmp_s = tmp_s.Replace("GO", Chr(245))
+        ' A line holding only "GO" splits, case-sensitive. Chr(245) acts as the separator, so text
+        ' containing that character splits too. Empty pieces are kept: "A GO B GO" on lines of their
+        ' own gives "A", "B", "".
+        tmp_s = System.Text.RegularExpressions.Regex.Replace(tmp_s, "(?m)^[ \t]*GO[ \t]*\r?$", Chr(245))
         res_str = tmp_s.Split(Chr(245))
         For i As Integer = 0 To res_str.Length - 1
             res_str(i) = res_str(i).Trim()
@@ -485,8 +485,9 @@ Public Class CompressedFile
 
     ''' <summary>
     ''' Decompresses from the start on every call. It collects lines between lines containing "****
-    ''' BEGIN: name" and "**** END: name". The match is by substring, so a name that is a prefix of
-    ''' another also matches. Returns "" when opening fails or the section is missing.
+    ''' BEGIN: name" and "**** END: name". The name must end at white space or at the end of the
+    ''' line, so a name that is a prefix of another does not match. Returns "" when opening fails or
+    ''' the section is missing.
     ''' </summary>
     Public Function CzytajSekcjeDanych(ByVal fn As String) As String
         Dim res As String = ""
@@ -504,14 +505,14 @@ Public Class CompressedFile
             tmp_line = Me.ReadCompreeedLine()
             If Me.PBlad = 0 Then
                 If flaga_czytania_zawartosci Then
-                    If tmp_line.Contains("**** END: " + fn.Trim) Then
+                    If System.Text.RegularExpressions.Regex.IsMatch(tmp_line, System.Text.RegularExpressions.Regex.Escape("**** END: " + fn.Trim) + "(?!\S)") Then
                         flaga_stop = True
                     ElseIf Not Me.PEof Then
                         res = res + tmp_line + vbCrLf
                     End If
 
                 Else
-                    If tmp_line.Contains("**** BEGIN: " + fn.Trim) Then
+                    If System.Text.RegularExpressions.Regex.IsMatch(tmp_line, System.Text.RegularExpressions.Regex.Escape("**** BEGIN: " + fn.Trim) + "(?!\S)") Then
                         flaga_czytania_zawartosci = True
                     End If
                 End If
