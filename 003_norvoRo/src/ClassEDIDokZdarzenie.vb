@@ -170,13 +170,13 @@ Public Class ClassEDIDokZdarzenie
 
                     ' The configuration must give exactly one row, and its konf_int2 is the
                     ' attribute id that customers are checked against.
-                    If sql_Select(oNav.Baza.PolaczenieAdoNet4_0(), True, DA, "SELECT konf_int2 FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=4 AND konf_KonfId=3", Nothing, Nothing, 1500, Nothing) Then
+                    If ProceduryWspolne.sql_Select(oNav.Baza.PolaczenieAdoNet4_0(), True, DA, "SELECT konf_int2 FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=4 AND konf_KonfId=3", Nothing, Nothing, 1500, Nothing) Then
                         ' Zero or duplicate rows, or a value of 0 or less, leave DokId at -1 and
                         ' nothing is offered. The next query reads konf_int2 while its text is
                         ' built, before DA is passed in again.
                         If (DA.Rows.Count = 1) AndAlso Not (IsDBNull(DA.Rows(0)("konf_int2"))) AndAlso (DA.Rows(0)("konf_int2") > 0) Then
                             'mamy identyfikator cechy z konfiguracji
-                            If sql_Select(oNav.Baza.PolaczenieAdoNet4_0(), True, DA, "SELECT ck_IdKhnt FROM dbo.kh_CechaKh WHERE ck_IdCecha=" & DA.Rows(0)("konf_int2").ToString & " AND ck_IdKhnt=" & idkh.ToString, Nothing, Nothing, 1500, Nothing) Then
+                            If ProceduryWspolne.sql_Select(oNav.Baza.PolaczenieAdoNet4_0(), True, DA, "SELECT ck_IdKhnt FROM dbo.kh_CechaKh WHERE ck_IdCecha=" & DA.Rows(0)("konf_int2").ToString & " AND ck_IdKhnt=" & idkh.ToString, Nothing, Nothing, 1500, Nothing) Then
                                 ' Any row means the customer carries the attribute.
                                 If DA.Rows.Count > 0 Then
                                     'kontrahent ma ta cechę
@@ -187,7 +187,7 @@ Public Class ClassEDIDokZdarzenie
                                     ' then shows no question even though DokId is set.
                                     DokNrPelny = CStr(If(IsDBNull(oDok.NumerPelny) OrElse oDok.NumerPelny Is Nothing, "", oDok.NumerPelny))
                                     'sprawdzenie czy już nie dodawano
-                                    If sql_Select(oNav.Baza.PolaczenieAdoNet4_0(), True, DA, "SELECT TOP 1 glg_DateTime FROM dbo.ralsaza_LogEcodZKFS WHERE glg_PrgId=4 AND glg_Rodzaj IN (102,106) AND glg_Status=0 AND glg_DokId=" & DokId.ToString & " ORDER BY glg_DateTime DESC", Nothing, Nothing, 1500, Nothing) Then
+                                    If ProceduryWspolne.sql_Select(oNav.Baza.PolaczenieAdoNet4_0(), True, DA, "SELECT TOP 1 glg_DateTime FROM dbo.ralsaza_LogEcodZKFS WHERE glg_PrgId=4 AND glg_Rodzaj IN (102,106) AND glg_Status=0 AND glg_DokId=" & DokId.ToString & " ORDER BY glg_DateTime DESC", Nothing, Nothing, 1500, Nothing) Then
                                         ' Only the newest log row with status 0 and kind 102 or
                                         ' 106 is used; a date after 2000-01-01 marks the document
                                         ' as sent before, and the user is still asked.
@@ -220,7 +220,7 @@ Public Class ClassEDIDokZdarzenie
     End Function
 
     Function PrzedOtwarciemTransakcjiUsuniecia() As StatusZdarzeniaEnum Implements ObiektZdarzenia.PrzedOtwarciemTransakcjiUsuniecia
-
+        PrzedOtwarciemTransakcjiUsuniecia = StatusZdarzeniaEnum.gtaStatusZdarzeniaOK
     End Function
 
     Function PrzedOtwarciemTransakcjiZapisu() As StatusZdarzeniaEnum Implements ObiektZdarzenia.PrzedOtwarciemTransakcjiZapisu

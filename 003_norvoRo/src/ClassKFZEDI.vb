@@ -45,7 +45,7 @@ Public Class ClassKFZEDI
     End Property
     Public ReadOnly Property Licencja() As InsERT.Licencja Implements InsERT.KomponentInfo.Licencja
         Get
-            Licencja.TekstLicencji = ""
+            Licencja = New InsERT.Licencja With {.TekstLicencji = ""}
         End Get
     End Property
     Public ReadOnly Property ProducentNazwa() As String Implements InsERT.KomponentInfo.ProducentNazwa

@@ -109,7 +109,7 @@ Class ProceduryWspolne
                 Exit Sub
             End If
 
-            LinkStr = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(LinkStr) & "\" & FileEXE)
+            LinkStr = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(LinkStr), FileEXE)
 
 
             For Each p As Process In Process.GetProcesses
@@ -170,7 +170,7 @@ Class ProceduryWspolne
             Dim PlikXmlKonfiguracyjny As String
 
 
-            PlikXmlKonfiguracyjny = IO.Path.Combine(IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Example Soft"), Reg_Proj_XML), Reg_Proj_XML.ToLower & ".xml")
+            PlikXmlKonfiguracyjny = IO.Path.Combine(IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RALSAZA"), Reg_Proj_XML), Reg_Proj_XML.ToLower & ".xml")
             MyGTStruct.SqlLogin = ""
             MyGTStruct.SqlHaslo = ""
 
