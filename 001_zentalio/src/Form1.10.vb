@@ -1,5 +1,5 @@
 Imports System.Security.Cryptography
-Imports Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Imports ADODB
 Imports System.Data.SqlClient
 Partial Public Class Form1

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.IO
-Imports zentalio.JR.Utils.GUI.Forms
-Imports Wspolne_RALSAZA
+Imports JR.Utils.GUI.Forms
+Imports fenrerex.Wspolne_RALSAZA
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

@@ -1,6 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Data.SqlClient
-Imports Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Imports ADODB
 
 Partial Public Class Form1

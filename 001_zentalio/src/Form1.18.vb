@@ -1,4 +1,4 @@
-Imports Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Imports System.IO
 
 Partial Public Class Form1

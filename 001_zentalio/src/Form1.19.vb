@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Xml
-Imports zentalio.Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Imports ICSharpCode.SharpZipLib.Zip
 Imports InsERT
 Imports ADODB

@@ -1,4 +1,4 @@
-Imports Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Imports ADODB
 
 Partial Public Class Form1

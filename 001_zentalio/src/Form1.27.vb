@@ -1,6 +1,6 @@
 Imports InsERT
 Imports Microsoft.Office.Interop
-Imports zentalio.Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 
 Imports System.Security.Cryptography
 
-Imports zentalio.JR.Utils.GUI.Forms
+Imports JR.Utils.GUI.Forms
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

@@ -2,11 +2,11 @@ Option Strict Off
 Imports System.Data.SqlClient
 Imports InsERT
 Imports System.Runtime.InteropServices
-Imports zentalio.JR.Utils.GUI
+Imports JR.Utils.GUI
 Imports System.IO.Compression
 Imports ICSharpCode.SharpZipLib.Zip
 Imports ICSharpCode.SharpZipLib.Core
-Imports Wspolne_RALSAZA.clsFV
+Imports fenrerex.Wspolne_RALSAZA.clsFV
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Xml
 Imports System.Xml.Serialization
 Imports System.ComponentModel
-Imports Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Imports zentalio.FXL_ecod
 
 Partial Public Class Form1

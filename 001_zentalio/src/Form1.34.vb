@@ -1,5 +1,5 @@
-Imports gtwsp = Wspolne_RALSAZA
-Imports algo = Wspolne_RALSAZA.Algorytmy_Na_Stringach
+Imports gtwsp = fenrerex.Wspolne_RALSAZA
+Imports algo = fenrerex.Wspolne_RALSAZA.Algorytmy_Na_Stringach
 Imports ns = System.Globalization.DateTimeFormatInfo
 Imports System.ComponentModel
 Imports System.Globalization
@@ -485,7 +485,7 @@ BladPakYszDokObcby:
             Dim idFlg As Int32 = -1
             Dim idFlgGrupy As Int32 = -1
             Dim flgDT As New DataTable
-            If sql_Select(SqlConn, True, flgDT, SQLTeZamNew, "Błąd sprawdzania flagi użytkownika", trans, 1500, Nothing) And flgDT.Rows.Count = 1 Then
+            If Wspolne_RALSAZA.sql_Select(SqlConn, True, flgDT, SQLTeZamNew, "Błąd sprawdzania flagi użytkownika", trans, 1500, Nothing) And flgDT.Rows.Count = 1 Then
                 If Not IsDBNull(flgDT.Rows(0).Item("flg_id")) Then
                     idFlg = flgDT.Rows(0).Item("flg_id")
                 End If

@@ -1,4 +1,4 @@
-Imports Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 
 Public Class fm_ZalozPolaWlasne
     ''' <summary>

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports ADODB
 Imports System.Xml
 Imports System.IO
-Imports zentalio.Wspolne_RALSAZA
+Imports fenrerex.Wspolne_RALSAZA
 Partial Public Class fm_konfiguracja
     Inherits System.Windows.Forms.Form
 

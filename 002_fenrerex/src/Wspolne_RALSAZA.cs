@@ -2,7 +2,6 @@ using Microsoft.VisualBasic;
 using System;
 using System.Data.SqlClient;
 using System.Windows.Forms;
-using ZestManLib;
 namespace fenrerex
 {
     public partial class Wspolne_RALSAZA
@@ -17,6 +16,14 @@ namespace fenrerex
         public static string NewLine()
         {
             string functionReturnValue = Environment.NewLine;
+            return functionReturnValue;
+        }
+
+        public static string NewLine(int ile)
+        {
+            string functionReturnValue = "";
+            for (int i = 0; i < ile; i++)
+                functionReturnValue += Environment.NewLine;
             return functionReturnValue;
         }
 
