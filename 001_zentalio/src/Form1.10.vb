@@ -299,11 +299,11 @@ uzupelnijdane:
             ' skipped ones.
             If Not (kontr Is Nothing) Then
                 kontr.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(kontr)
+                Marshal.ReleaseComObject(kontr)
             End If
             If Not (Dok Is Nothing) Then
                 Dok.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(Dok)
+                Marshal.ReleaseComObject(Dok)
             End If
         Next
         ' The Sfera window state is restored only when the picker was shown.
@@ -421,11 +421,11 @@ uzupelnijdane:
         Next
         If Not (Dok Is Nothing) Then
             Dok.Zamknij()
-            Runtime.InteropServices.Marshal.ReleaseComObject(Dok)
+            Marshal.ReleaseComObject(Dok)
         End If
         If Not (kontr Is Nothing) Then
             kontr.Zamknij()
-            Runtime.InteropServices.Marshal.ReleaseComObject(kontr)
+            Marshal.ReleaseComObject(kontr)
         End If
         ' zrob_kolory runs after all rows are added, so new rows get their colours in one pass.
         zrob_kolory()

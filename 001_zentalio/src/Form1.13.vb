@@ -446,7 +446,7 @@ Partial Public Class Form1
         ' The return value is set before cleanup, so a failing Zamknij or ReleaseComObject cannot
         ' change it.
         Try
-            If oKontrah IsNot Nothing Then oKontrah.Zamknij() : System.Runtime.InteropServices.Marshal.ReleaseComObject(oKontrah)
+            If oKontrah IsNot Nothing Then oKontrah.Zamknij() : Marshal.ReleaseComObject(oKontrah)
         Catch ex As Exception
 
         End Try

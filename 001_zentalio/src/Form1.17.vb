@@ -183,16 +183,16 @@ Partial Public Class Form1
             If pod_op.Identyfikator = pod_dos.Identyfikator Then
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
             Else
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
                 If pod_dos IsNot Nothing Then
                     pod_dos.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_dos)
+                    Marshal.ReleaseComObject(pod_dos)
                 End If
             End If
 
@@ -342,16 +342,16 @@ Partial Public Class Form1
             If pod_op.Identyfikator = pod_dos.Identyfikator Then
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
             Else
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
                 If pod_dos IsNot Nothing Then
                     pod_dos.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_dos)
+                    Marshal.ReleaseComObject(pod_dos)
                 End If
             End If
 
@@ -1084,7 +1084,7 @@ Partial Public Class Form1
 
             If Not towar Is Nothing Then
                 towar.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(towar)
+                Marshal.ReleaseComObject(towar)
             End If
 
         Catch exc As Exception
@@ -1094,16 +1094,16 @@ Partial Public Class Form1
             If pod_op.Identyfikator = pod_dos.Identyfikator Then
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
             Else
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
                 If pod_dos IsNot Nothing Then
                     pod_dos.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_dos)
+                    Marshal.ReleaseComObject(pod_dos)
                 End If
             End If
 
@@ -1257,16 +1257,16 @@ Partial Public Class Form1
             If pod_op.Identyfikator = pod_dos.Identyfikator Then
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
             Else
                 If pod_op IsNot Nothing Then
                     pod_op.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_op)
+                    Marshal.ReleaseComObject(pod_op)
                 End If
                 If pod_dos IsNot Nothing Then
                     pod_dos.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pod_dos)
+                    Marshal.ReleaseComObject(pod_dos)
                 End If
             End If
 

@@ -65,7 +65,7 @@ Partial Public Class Form1
         ' ignored.
         Try
             firmakontrahent.Zamknij() : odbiorcakontrahent.Zamknij()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(firmakontrahent) : System.Runtime.InteropServices.Marshal.ReleaseComObject(odbiorcakontrahent)
+            Marshal.ReleaseComObject(firmakontrahent) : Marshal.ReleaseComObject(odbiorcakontrahent)
         Catch ex As Exception
         End Try
 
@@ -135,7 +135,7 @@ Partial Public Class Form1
                 poz = poz + 1
             Next
             If tw IsNot Nothing Then
-                tw.Zamknij() : System.Runtime.InteropServices.Marshal.ReleaseComObject(tw)
+                tw.Zamknij() : Marshal.ReleaseComObject(tw)
             End If
 
         Catch ex As Exception

@@ -137,10 +137,10 @@ Partial Public Class Form1
 		' The split-payment flag is read from the database only when GTWersja is above 5800. If
 		' sql_Select_Value succeeds, the GoTo skips the reset at 132. For older versions, or when
 		' the query fails, coko_mpp is False and PaymentInformation is omitted.
-		If GTWersja > 5800 Then
+		If Myconn.GTWersja > 5800 Then
 			Dim tr_sql = "SELECT dok_MechanizmPodzielonejPlatnosci FROM dbo.dok__dokument WHERE dok_id=" +
 						 korekta_Zam_trans_Id.ToString
-			If sql_Select_Value(SqlConn, True, coko_mpp, tr_sql, "dok_MechanizmPodzielonejPlatnosci", Nothing, Nothing, 1500) Then
+			If sql_Select_Value(Myconn.SqlConn, True, coko_mpp, tr_sql, "dok_MechanizmPodzielonejPlatnosci", Nothing, Nothing, 1500) Then
 				GoTo gr1
 			End If
 		End If
@@ -1077,7 +1077,7 @@ gr1:
 			Xdoc.Save(ns2 & ".xml")
 			' The export flag is set only after Save succeeded. If Save throws, the flag stays
 			' unset and the function returns False.
-			UstawFlageKategorieEksport(SqlConn, korekta_Zam_trans_Id, -1, 1, Date.MinValue, Nothing)
+			UstawFlageKategorieEksport(Myconn.SqlConn, korekta_Zam_trans_Id, -1, 1, Date.MinValue, Nothing)
 		Catch ex As Exception
 			blad("Błąd zapisu pliku XML", ex, Nothing, Nothing)
 			XML_FS_Zap_ = False

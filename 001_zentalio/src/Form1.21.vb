@@ -232,7 +232,7 @@ Partial Public Class Form1
             ' The contractor COM object is closed and released before returning on failure.
             If Not IsNothing(kontra) Then
                 kontra.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(kontra)
+                Marshal.ReleaseComObject(kontra)
             End If
             Return False
         End Try
@@ -333,14 +333,14 @@ Partial Public Class Form1
 
             If Not towar Is Nothing Then
                 towar.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(towar)
+                Marshal.ReleaseComObject(towar)
             End If
 
         Catch ex As Exception
             blad("Błąd tworzenia zawartości pozycji XML", ex, Nothing, Nothing)
             If Not IsNothing(kontra) Then
                 kontra.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(kontra)
+                Marshal.ReleaseComObject(kontra)
             End If
             Return False
         End Try
@@ -358,7 +358,7 @@ Partial Public Class Form1
             blad("Błąd tworzenia zawartości podsumowania XML", ex, Nothing, Nothing)
             If Not IsNothing(kontra) Then
                 kontra.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(kontra)
+                Marshal.ReleaseComObject(kontra)
             End If
             Return False
         End Try

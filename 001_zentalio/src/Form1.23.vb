@@ -154,16 +154,16 @@ Partial Public Class Form1
             If oKh_Potw.Identyfikator = oKh_Zamaw.Identyfikator Then
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
             Else
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
                 If oKh_Zamaw IsNot Nothing Then
                     oKh_Zamaw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Zamaw)
+                    Marshal.ReleaseComObject(oKh_Zamaw)
                 End If
             End If
             Return False
@@ -225,16 +225,16 @@ Partial Public Class Form1
             If oKh_Potw.Identyfikator = oKh_Zamaw.Identyfikator Then
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
             Else
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
                 If oKh_Zamaw IsNot Nothing Then
                     oKh_Zamaw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Zamaw)
+                    Marshal.ReleaseComObject(oKh_Zamaw)
                 End If
             End If
             Return False
@@ -414,23 +414,23 @@ Partial Public Class Form1
             Next
             If oTw IsNot Nothing Then
                 oTw.Zamknij()
-                Runtime.InteropServices.Marshal.ReleaseComObject(oTw)
+                Marshal.ReleaseComObject(oTw)
             End If
         Catch ex As Exception
             blad("Błąd tworzenia zawartości pozycji XML", ex, Nothing, Nothing)
             If oKh_Potw.Identyfikator = oKh_Zamaw.Identyfikator Then
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
             Else
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
                 If oKh_Zamaw IsNot Nothing Then
                     oKh_Zamaw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Zamaw)
+                    Marshal.ReleaseComObject(oKh_Zamaw)
                 End If
             End If
             Return False
@@ -450,16 +450,16 @@ Partial Public Class Form1
             If oKh_Potw.Identyfikator = oKh_Zamaw.Identyfikator Then
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
             Else
                 If oKh_Potw IsNot Nothing Then
                     oKh_Potw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Potw)
+                    Marshal.ReleaseComObject(oKh_Potw)
                 End If
                 If oKh_Zamaw IsNot Nothing Then
                     oKh_Zamaw.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oKh_Zamaw)
+                    Marshal.ReleaseComObject(oKh_Zamaw)
                 End If
             End If
             Return False

@@ -313,7 +313,7 @@ Partial Public Class Form1
             ' that one bad close does not stop the batch.
             Try
                 gen.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(gen)
+                Marshal.ReleaseComObject(gen)
                 gen = Nothing
             Catch ex As Exception
             End Try
@@ -467,7 +467,7 @@ Partial Public Class Form1
 
             Try
                 gen.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(gen)
+                Marshal.ReleaseComObject(gen)
                 gen = Nothing
             Catch ex As Exception
             End Try

@@ -123,7 +123,7 @@ Partial Public Class Form1
             ' Errors are swallowed so a failed close does not stop the remaining documents.
             Try
                 doc.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
+                Marshal.ReleaseComObject(doc)
                 doc = Nothing
             Catch ex2 As Exception
 
@@ -224,7 +224,7 @@ Partial Public Class Form1
 
             Try
                 doc.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
+                Marshal.ReleaseComObject(doc)
                 doc = Nothing
             Catch ex2 As Exception
 
@@ -341,7 +341,7 @@ Partial Public Class Form1
 
             Try
                 doc.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
+                Marshal.ReleaseComObject(doc)
                 doc = Nothing
             Catch ex2 As Exception
 

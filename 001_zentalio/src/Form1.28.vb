@@ -356,7 +356,7 @@ Partial Public Class Form1
                     DocZK.Zamknij()
                     ' DocZK is reused for the next document, so each one is closed and its COM
                     ' reference released here.
-                    Runtime.InteropServices.Marshal.ReleaseComObject(DocZK)
+                    Marshal.ReleaseComObject(DocZK)
                 End If
                 ListaIDkontrahent.Add(CInt(row("do_id")))
             Catch ex As Exception

@@ -247,7 +247,7 @@ p:
             vat.PrimaryKey = pmk4
 
             cmbM_Magazyn.Init(lk_Magazyn, Myconn.SqlConn, OSF.MagazynId, False)
-            cmbM_Magazyn.DodajUruchomienieProceduryPoZmianieMagazynu(AddressOf Zapisz_waluty)
+            cmbM_Magazyn.DodajUruchomienieProceduryPoZmianieMagazynu(AddressOf cmbM_magazyn_MagazynChanged)
 
         End If
         ' Demo is always reset here, whatever co is.

@@ -240,7 +240,7 @@ Partial Public Class Form1
                                             ' The product COM object is released explicitly after
                                             ' Zamknij so that the reference is not held until
                                             ' garbage collection.
-                                            Runtime.InteropServices.Marshal.ReleaseComObject(GTow)
+                                            Marshal.ReleaseComObject(GTow)
                                         End If
                                     Catch ex As Exception
                                         blad("Błąd aktualizacji opisu towaru - numer seryjny", ex)
@@ -253,7 +253,7 @@ Partial Public Class Form1
 
                                             GTow.Zapisz()
                                             GTow.Zamknij()
-                                            Runtime.InteropServices.Marshal.ReleaseComObject(GTow)
+                                            Marshal.ReleaseComObject(GTow)
                                         End If
                                     Catch ex As Exception
                                         blad("Błąd aktualizacji uwag towaru - numer seryjny", ex)
@@ -347,7 +347,7 @@ Partial Public Class Form1
                 GtDok.Zapisz()
                 If GtDok IsNot Nothing Then
                     GtDok.Zamknij()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(GtDok)
+                    Marshal.ReleaseComObject(GtDok)
                 End If
                 ' The document id is recorded only after Zapisz succeeds, which is what keeps
                 ' failed documents in DTdokumenty.

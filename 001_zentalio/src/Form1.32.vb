@@ -591,7 +591,7 @@ Partial Public Class Form1
                     ' and the error path.
                     If PoDocTmp IsNot Nothing Then
                         PoDocTmp.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(PoDocTmp)
+                        Marshal.ReleaseComObject(PoDocTmp)
                     End If
 
                     MeTopMost(Me)
@@ -602,7 +602,7 @@ Partial Public Class Form1
             blad("Błąd Sfera GT wczytania dokumentu", ex, Nothing, Nothing)
             If PoDocTmp IsNot Nothing Then
                 PoDocTmp.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(PoDocTmp)
+                Marshal.ReleaseComObject(PoDocTmp)
             End If
         End Try
 

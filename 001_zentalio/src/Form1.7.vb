@@ -210,7 +210,7 @@ Partial Public Class Form1
             Try
                 If kh1 IsNot Nothing Then
                     kh1.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(kh1)
+                    Marshal.ReleaseComObject(kh1)
                 End If
             Catch ex As Exception
 
@@ -228,11 +228,11 @@ Partial Public Class Form1
                 Try
                     If kh1 IsNot Nothing Then
                         kh1.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(kh1)
+                        Marshal.ReleaseComObject(kh1)
                     End If
                     If kh2 IsNot Nothing Then
                         kh2.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(kh2)
+                        Marshal.ReleaseComObject(kh2)
                     End If
                 Catch ex As Exception
 
@@ -248,12 +248,12 @@ Partial Public Class Form1
                 Try
                     If kh1 IsNot Nothing Then
                         kh1.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(kh1)
+                        Marshal.ReleaseComObject(kh1)
                     End If
 
                     If kh2 IsNot Nothing Then
                         kh2.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(kh2)
+                        Marshal.ReleaseComObject(kh2)
                     End If
 
                 Catch ex As Exception
@@ -280,12 +280,12 @@ Partial Public Class Form1
                 Try
                     If kh1 IsNot Nothing Then
                         kh1.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(kh1)
+                        Marshal.ReleaseComObject(kh1)
                     End If
 
                     If kh2 IsNot Nothing Then
                         kh2.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(kh2)
+                        Marshal.ReleaseComObject(kh2)
                     End If
 
                 Catch ex As Exception
@@ -387,15 +387,15 @@ Partial Public Class Form1
         Try
             If twr IsNot Nothing Then
                 twr.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(twr)
+                Marshal.ReleaseComObject(twr)
             End If
             If kh1 IsNot Nothing Then
                 kh1.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(kh1)
+                Marshal.ReleaseComObject(kh1)
             End If
             If kh2 IsNot Nothing Then
                 kh2.Zamknij()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(kh2)
+                Marshal.ReleaseComObject(kh2)
             End If
         Catch ex As Exception
 

@@ -7,7 +7,7 @@ Imports System.IO
 Partial Public Class fm_konfiguracja
     Inherits System.Windows.Forms.Form
 
-    Dim AnulowanyZapis As Boolean = False
+    Friend AnulowanyZapis As Boolean = False
     Dim cmbM_NumerWZ As New ComboMenuBox
     Dim cmbM_KhCechaWZ As New ComboMenuBox
     Dim cmbM_KFZPrzyczyna As New ComboMenuBox

@@ -1,4 +1,4 @@
-Imports zentalio.JR.Utils.GUI.Forms
+Imports JR.Utils.GUI.Forms
 
 Partial Public Class fm_konfiguracja
     Inherits System.Windows.Forms.Form
