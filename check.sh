@@ -4,6 +4,9 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build zentalio.sln -nologo -v q
+# The SQL Server stand-in (127.0.0.1,14330, fresh databases) runs while the tests run.
+bash stubs/sqlserver.sh start
+trap 'bash stubs/sqlserver.sh stop' EXIT
 export MONO_IOMAP=all
 pkgs=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$pkgs/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
