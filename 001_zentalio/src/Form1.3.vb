@@ -250,8 +250,6 @@ p:
             cmbM_Magazyn.DodajUruchomienieProceduryPoZmianieMagazynu(AddressOf cmbM_magazyn_MagazynChanged)
 
         End If
-        ' Demo is always reset here, whatever co is.
-        Demo = False
         ' Exactly one subject row is required, or the process ends. With co 1 or 6 the table is
         ' not reloaded, so it must already hold data from an earlier call.
         If podmiot.Rows.Count = 1 Then

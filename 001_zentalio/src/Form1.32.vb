@@ -3,7 +3,6 @@ Imports System.Diagnostics
 Imports System.Xml
 Imports System.ComponentModel
 Imports System.Threading
-Imports System.Environment
 
 
 

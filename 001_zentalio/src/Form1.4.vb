@@ -87,11 +87,11 @@ Partial Public Class Form1
             DGVdane.Columns("do_WartNetto").Resizable = DataGridViewTriState.NotSet
             DGVdane.Columns("do_WartNetto").Width = 125
 
-            DGVdane.Columns("do_uwagi").Visible = True
-            DGVdane.Columns("do_uwagi").HeaderText = "Uwagi"
-            DGVdane.Columns("do_uwagi").FillWeight = 130
-            DGVdane.Columns("do_uwagi").DisplayIndex = 5
-            DGVdane.Columns("do_uwagi").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
+            DGVdane.Columns("do_Uwagi").Visible = True
+            DGVdane.Columns("do_Uwagi").HeaderText = "Uwagi"
+            DGVdane.Columns("do_Uwagi").FillWeight = 130
+            DGVdane.Columns("do_Uwagi").DisplayIndex = 5
+            DGVdane.Columns("do_Uwagi").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
 
 
             ' Rows are shown by issue date, oldest first.
@@ -102,7 +102,7 @@ Partial Public Class Form1
             DGVdane.Columns("do_DataWyst").ReadOnly = True
             DGVdane.Columns("do_finazwa").ReadOnly = True
             DGVdane.Columns("do_WartNetto").ReadOnly = True
-            DGVdane.Columns("do_uwagi").ReadOnly = True
+            DGVdane.Columns("do_Uwagi").ReadOnly = True
 
             PanelDown.Visible = False
             ' The bottom padding of 8 applies only while PanelDown is hidden; modes that show the
@@ -223,7 +223,7 @@ Partial Public Class Form1
             DGVdane.Sort(DGVdane.Columns("do_DataWyst"), System.ComponentModel.ListSortDirection.Ascending)
             DGVdane.Columns("do_DataWyst").ReadOnly = True
             DGVdane.Columns("do_finazwa").ReadOnly = True
-            DGVdane.Columns("do_uwagi").ReadOnly = True
+            DGVdane.Columns("do_Uwagi").ReadOnly = True
 
             PanelDown.Visible = False
             PanelGrid.Padding = New Padding(8, 0, 0, 8)
@@ -325,7 +325,7 @@ Partial Public Class Form1
             DGVdane.Columns("do_DataWyst").ReadOnly = True
             DGVdane.Columns("do_finazwa").ReadOnly = True
             DGVdane.Columns("do_WartNetto").ReadOnly = True
-            DGVdane.Columns("do_uwagi").ReadOnly = True
+            DGVdane.Columns("do_Uwagi").ReadOnly = True
 
             PanelDown.Visible = True
             PanelGrid.Padding = New Padding(8, 0, 0, 0)
@@ -484,7 +484,7 @@ Partial Public Class Form1
             DGVdane.Columns("do_DataWyst").ReadOnly = True
             DGVdane.Columns("do_finazwa").ReadOnly = True
             DGVdane.Columns("do_WartNetto").ReadOnly = True
-            DGVdane.Columns("do_uwagi").ReadOnly = True
+            DGVdane.Columns("do_Uwagi").ReadOnly = True
             DGVdane.Sort(DGVdane.Columns("do_DataWyst"), System.ComponentModel.ListSortDirection.Ascending)
             PanelDown.Visible = True
             PanelGrid.Padding = New Padding(8, 0, 0, 0)

@@ -95,7 +95,7 @@ Partial Public Class Form1
             DGVdane.Columns("do_DataWyst").ReadOnly = True
             DGVdane.Columns("do_finazwa").ReadOnly = True
             DGVdane.Columns("do_WartNetto").ReadOnly = True
-            DGVdane.Columns("do_uwagi").ReadOnly = True
+            DGVdane.Columns("do_Uwagi").ReadOnly = True
 
 
             PanelDown.Visible = False
@@ -167,11 +167,11 @@ Partial Public Class Form1
             DGVdane.Columns("do_WartBrutto").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
             DGVdane.Columns("do_WartBrutto").Resizable = DataGridViewTriState.NotSet
             DGVdane.Columns("do_WartBrutto").Width = 105
-            DGVdane.Columns("do_uwagi").Visible = True
-            DGVdane.Columns("do_uwagi").HeaderText = "Uwagi"
-            DGVdane.Columns("do_uwagi").FillWeight = 100
-            DGVdane.Columns("do_uwagi").DisplayIndex = 6
-            DGVdane.Columns("do_uwagi").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
+            DGVdane.Columns("do_Uwagi").Visible = True
+            DGVdane.Columns("do_Uwagi").HeaderText = "Uwagi"
+            DGVdane.Columns("do_Uwagi").FillWeight = 100
+            DGVdane.Columns("do_Uwagi").DisplayIndex = 6
+            DGVdane.Columns("do_Uwagi").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
 
             DGVdane.Sort(DGVdane.Columns("do_DataWyst"), System.ComponentModel.ListSortDirection.Ascending)
 
@@ -181,7 +181,7 @@ Partial Public Class Form1
             DGVdane.Columns("do_DataWyst").ReadOnly = True
             DGVdane.Columns("do_finazwa").ReadOnly = True
             DGVdane.Columns("do_WartNetto").ReadOnly = True
-            DGVdane.Columns("do_uwagi").ReadOnly = True
+            DGVdane.Columns("do_Uwagi").ReadOnly = True
 
             PanelDown.Visible = False
             PanelGrid.Padding = New Padding(8, 0, 0, 8)

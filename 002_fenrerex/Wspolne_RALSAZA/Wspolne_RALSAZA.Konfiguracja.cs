@@ -11,7 +11,8 @@ namespace fenrerex
         /// dbo.ralsaza_konfiguracja, keyed by program number (konf_prgId) and record number
         /// (konf_KonfId, 1 to 3). Each value has its column: VInt2 is konf_int2, VBool1 konf_bool1,
         /// VMoney1 konf_money1, VStr1 konf_str1, VStrL8 konf_strL8. The table is created when it is
-        /// missing. A record not yet in the table starts with zeros, False and empty texts.
+        /// missing. A record not yet in the table starts with -1 in every number (the callers' "not set"),
+        /// False and empty texts.
         /// </summary>
         public class Konfiguracja_RALSAZA
         {
@@ -77,6 +78,8 @@ namespace fenrerex
                     }
                     else
                     {
+                        VInt1 = VInt2 = VInt3 = VInt4 = VInt5 = VInt6 = VInt7 = VInt8 = VInt9 = VInt10 = -1;
+                        VMoney1 = VMoney2 = VMoney3 = VMoney4 = VMoney5 = -1m;
                         _DefaultData = true;
                     }
                 }

@@ -99,6 +99,8 @@ Namespace fenrerex
 
         Private Sub tmSplash_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmSplash.Tick
             tmSplash.Stop()
+            ' A window disabled by a modal dialog (the database choice, the login) ignores Close under Mono.
+            Me.Enabled = True
             Me.Close()
         End Sub
 

@@ -1,0 +1,31 @@
+#!/usr/bin/env bash
+# Starts the program zentalio.exe on the stand-ins, as a user starts it:
+#   bash start.sh [program arguments, e.g. /ZK]
+# Builds the program when it is missing or older than its sources, starts the SQL Server stand-in
+# (127.0.0.1,14330, sa/demo) keeping its databases between starts, points the licence server and
+# the update manifest settings at their stand-in files, and runs the program under Mono on the X
+# display in DISPLAY (without one: xvfb-run -a bash start.sh).
+# Settings (environment): STANDIN_SQL_PORT (14330), STANDIN_SQL_DATA (the stand-in's databases,
+# default ~/.local/share/zentalio/sqlserver). The stand-in keeps running after the program ends;
+# stop it with: bash stubs/sqlserver.sh stop
+set -euo pipefail
+cd "$(dirname "$0")"
+here=$(pwd)
+
+if [ -z "${DISPLAY:-}" ]; then
+  echo "No X display (DISPLAY is not set). Run the program under a virtual one: xvfb-run -a bash start.sh $*" >&2
+  exit 1
+fi
+
+exe=001_zentalio/src/bin/Debug/net48/zentalio.exe
+if [ ! -f "$exe" ] || [ -n "$(find 001_zentalio/src 002_fenrerex stubs/InsERT -path '*/bin' -prune -o -path '*/obj' -prune -o \( -name '*.vb' -o -name '*.cs' -o -name '*.resx' -o -name '*proj' \) -newer "$exe" -print | head -1)" ]; then
+  dotnet build 001_zentalio/src/zentalio.vbproj -nologo -v q
+fi
+
+export STANDIN_SQL_DATA=${STANDIN_SQL_DATA:-${XDG_DATA_HOME:-$HOME/.local/share}/zentalio/sqlserver}
+bash stubs/sqlserver.sh start --keep
+
+export MONO_IOMAP=all
+export RALSAZA_UPDATE_MANIFEST=$here/stubs/update/ZENTALIO.xml
+export RALSAZA_LICENSE_SERVER=$here/stubs/license/license_server.xml
+exec mono --debug "$exe" "$@"
