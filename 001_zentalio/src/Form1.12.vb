@@ -30,10 +30,10 @@ Partial Public Class Form1
             For Each s In Dialog.FileNames
                 ' Files removed between selection and import are skipped silently.
                 If IO.File.Exists(s) Then
-                    ' Routing goes by extension. ".zip" goes to the ZIP import, ".xml" in any case
+                    ' Routing goes by extension in any case. ".zip" goes to the ZIP import, ".xml"
                     ' goes to the XML import, and everything else, .txt and .edi included, goes to
                     ' the EDIFACT loader.
-                    If Path.GetExtension(s) = ".zip" Then
+                    If Path.GetExtension(s).ToUpper() = ".ZIP" Then
                         DodajZK_ZIP(s)
                     Else
                         If Path.GetExtension(s).ToUpper() = ".XML" Then

@@ -61,6 +61,8 @@ Partial Public Class Form1
             Else
                 DodajZK_LoadEdifact(tempFile)
             End If
+            ' The .zip, not the temporary file of its entry, is queued for deletion or archiving.
+            If LSkasujPlikiXML.Remove(System.IO.Path.GetFullPath(tempFile)) AndAlso Not LSkasujPlikiXML.Contains(System.IO.Path.GetFullPath(plik)) Then LSkasujPlikiXML.Add(System.IO.Path.GetFullPath(plik))
 
             Try
                 ' A failed delete is ignored so the remaining entries still load.
@@ -187,7 +189,7 @@ Partial Public Class Form1
         Else
 
 
-            lodbk = ZnajdzKhGlnNIP(Kontrahent_.GLN, Kontrahent_.Nazwa, konf.VInt4, "PŁATNIKA", Kontrahent_.Adres, Kontrahent_.KodP, Kontrahent_.Miasto, Kontrahent_.KrajGTID, KontrahentDostawa_.VATID, False)
+            lodbk = ZnajdzKhGlnNIP(Kontrahent_.GLN, Kontrahent_.Nazwa, konf.VInt4, "PŁATNIKA", Kontrahent_.Adres, Kontrahent_.KodP, Kontrahent_.Miasto, Kontrahent_.KrajGTID, Kontrahent_.VATID, False)
             zGLN = ZnajdzKhGlnNIP(KontrahentDostawa_.GLN, KontrahentDostawa_.Nazwa, konf.VInt5, "KONTRAHENTA", KontrahentDostawa_.Adres, KontrahentDostawa_.KodP, KontrahentDostawa_.Miasto, KontrahentDostawa_.KrajGTID, KontrahentDostawa_.VATID, False)
             ' In payer/recipient mode both must be found. Otherwise both are cleared and the
             ' document is dropped below.

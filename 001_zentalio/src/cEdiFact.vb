@@ -123,11 +123,8 @@ Public Class cEdiFact
                             Wynik.Add(Dok)
                             Dok = ""
                             Spec = ChrW(0)
-                            ' Anything after the first unescaped apostrophe on a physical line is
-                            ' dropped, so the file must carry at most one segment per line. Dok is
-                            ' not cleared at a line break, so a segment spread over several lines
-                            ' is joined back with no separator between the parts.
-                            Exit For
+                            ' Dok is not cleared at a line break, so a segment spread over several
+                            ' lines is joined back with no separator between the parts.
                         End If
                     Else
                         If CStr(l(i)) = "?" Then
