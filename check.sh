@@ -8,6 +8,8 @@ dotnet build zentalio.sln -nologo -v q
 bash stubs/sqlserver.sh start
 trap 'bash stubs/sqlserver.sh stop' EXIT
 export MONO_IOMAP=all
+# The program reads and writes numbers and dates the Polish way (decimal comma), as on its users' machines.
+export LANG=pl_PL.UTF-8
 pkgs=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$pkgs/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 res=tests/bin/results.xml

@@ -26,6 +26,8 @@ export STANDIN_SQL_DATA=${STANDIN_SQL_DATA:-${XDG_DATA_HOME:-$HOME/.local/share}
 bash stubs/sqlserver.sh start --keep
 
 export MONO_IOMAP=all
+# The program reads and writes numbers and dates the Polish way (decimal comma), as on its users' machines.
+export LANG=pl_PL.UTF-8
 export RALSAZA_UPDATE_MANIFEST=$here/stubs/update/ZENTALIO.xml
 export RALSAZA_LICENSE_SERVER=$here/stubs/license/license_server.xml
 exec mono --debug "$exe" "$@"
