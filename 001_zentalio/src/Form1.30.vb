@@ -350,10 +350,11 @@ Partial Public Class Form1
                 xsSuDokument.VatLiczonyAutomatycznie = False
                 ' VAT rows belong to this document when vt_doid equals do_id. A rate is matched by
                 ' the id PodajVATid returns, so XML rates with no Subiekt id are never compared.
+                ' The rows come per rate as before, correction, after; the correction one is compared.
                 For Each rvat As DataRow In DTsVat.Rows
                     If rvat.Item("vt_doid") = ilerazy Then
                         VatId = PodajVATid(CDec(rvat.Item("vt_stvat")))
-                        For Each xsSuVat In xsSuDokument.PozycjeVat
+                        For iv As Integer = 2 To xsSuDokument.PozycjeVat.Liczba Step 3 : xsSuVat = xsSuDokument.PozycjeVat.Item(iv)
                             If xsSuVat.VatId = VatId Then
                                 If xsSuVat.WartoscBrutto <> rvat.Item("vt_CBrutto") OrElse xsSuVat.WartoscNetto <> rvat.Item("vt_CNetto") OrElse xsSuVat.WartoscVat <> rvat.Item("vt_CVAT") Then
                                     Difvat = True
@@ -373,7 +374,7 @@ Partial Public Class Form1
                     For Each rvat As DataRow In DTsVat.Rows
                         If rvat.Item("vt_doid") = ilerazy Then
                             VatId = PodajVATid(CDec(rvat.Item("vt_stvat")))
-                            For Each xsSuVat In xsSuDokument.PozycjeVat
+                            For iv As Integer = 2 To xsSuDokument.PozycjeVat.Liczba Step 3 : xsSuVat = xsSuDokument.PozycjeVat.Item(iv)
                                 If xsSuVat.VatId = VatId Then
                                     If xsSuVat.WartoscBrutto <> rvat.Item("vt_CBrutto") OrElse xsSuVat.WartoscNetto <> rvat.Item("vt_CNetto") OrElse xsSuVat.WartoscVat <> rvat.Item("vt_CVAT") Then
                                         xsSuVat.WartoscNetto = rvat.Item("vt_CNetto")
@@ -460,7 +461,7 @@ Partial Public Class Form1
 
                 ' The ids collected here are removed from DTdokumenty after the loop, so those
                 ' rows are not sent again.
-                lbledVoid.Add(CInt(rowD.Item("do_id")))
+                If CzyWartoscijest = 2 Then bError = True Else lbledVoid.Add(CInt(rowD.Item("do_id")))
 
             Catch ex As Exception
                 ' A save error is logged and the loop goes on with the next document. Only the

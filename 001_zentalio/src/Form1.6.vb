@@ -57,6 +57,7 @@ Partial Public Class Form1
             Next j
 e2:
         Next i
+        If NSSR Is Nothing Then GoTo e4
         SubNodes = NSSR.ChildNodes
         If SubNodes.Count < 1 Then GoTo e4
         For j = 0 To SubNodes.Count - 1
@@ -66,6 +67,7 @@ e2:
             End Select
         Next j
 e4:
+        If Nfn Is Nothing Then GoTo e3
         SubNodes = Nfn.ChildNodes
         If SubNodes.Count < 1 Then GoTo e3
         For j = 0 To SubNodes.Count - 1
