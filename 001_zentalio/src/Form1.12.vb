@@ -74,7 +74,7 @@ Partial Public Class Form1
                 If IO.File.Exists(s) Then
                     ' The correction flag is passed unchanged to whichever importer handles the
                     ' file.
-                    If Path.GetExtension(s) = ".zip" Then
+                    If Path.GetExtension(s).ToUpper() = ".ZIP" Then
                         DodajFZ_ZIP(s, CzyKorekta)
                     Else
                         If Path.GetExtension(s).ToUpper() = ".XML" Then

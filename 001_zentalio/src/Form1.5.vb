@@ -310,6 +310,8 @@ Partial Public Class Form1
             Else
                 DodajFZ_EDIFACT(plik_tymczasowy, CzyKorekta)
             End If
+            ' The .zip, not the temporary file of its entry, is queued for deletion or archiving.
+            If LSkasujPlikiXML.Remove(Path.GetFullPath(plik_tymczasowy)) AndAlso Not LSkasujPlikiXML.Contains(Path.GetFullPath(plik)) Then LSkasujPlikiXML.Add(Path.GetFullPath(plik))
 
             ' A failed delete is ignored, and the temp file is left in the temp folder.
             Try       'jeżeli mamy otwarty buffor na wypakowanie pliku, to możne sie nie dać skasować
