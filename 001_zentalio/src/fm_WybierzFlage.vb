@@ -35,6 +35,8 @@ Public Class fm_WybierzFlage
 
     Private Sub fm_WybierzFlage_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         With dgv
+            ' Mono's grid makes no column for a byte() (image) field of the bound table.
+            If .Columns("flw") Is Nothing Then .Columns.Add(New DataGridViewImageColumn With {.Name = "flw", .DataPropertyName = "flw"})
             .Columns("flw").Visible = True
             .Columns("ID").Visible = False
             .Columns("flw").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter

@@ -395,7 +395,7 @@ Partial Public Class fm_konfiguracja
 #End Region
 
 
-    Private Sub cb_tw_BiC_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cb_tw_BiC_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmb_tw_BiC.SelectedIndexChanged
         ' Index 8 is "Nie używane" and may repeat freely. A clash only shows a tooltip; the
         ' selection is kept.
         If cmb_tw_BiC.SelectedIndex < 8 Then
@@ -408,7 +408,7 @@ Partial Public Class fm_konfiguracja
         End If
     End Sub
 
-    Private Sub cb_tw_syn_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cb_tw_syn_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmb_tw_syn.SelectedIndexChanged
         ' Same rule as for cmb_tw_BiC: indexes 0-7 are custom fields that must not be shared with
         ' the other field lists.
         If cmb_tw_syn.SelectedIndex < 8 Then

@@ -213,7 +213,7 @@ Public Class fm_parametry_kh
             Exit Sub
         End If
 
-        If cmb_kh_EcodVer.Enabled AndAlso cmb_kh_EcodVer.SelectedIndex >= 0 AndAlso Form1.WersjaUprawenien < 260 Then
+        If cmb_kh_EcodVer.Enabled AndAlso cmb_kh_EcodVer.SelectedIndex > 0 AndAlso Form1.WersjaUprawenien < 260 Then
             blad("Możliwość obsługi wersji pliku EDI per kontrahent wymaga zakupienia aktualizacji programu." & NewLine(1) & "Zmiany nie zostały zapisane", Nothing, Nothing, Nothing)
             Exit Sub
         End If
@@ -224,7 +224,7 @@ Public Class fm_parametry_kh
             Exit Sub
         End If
 
-        If cmb_kh_RachBank.Enabled AndAlso cmb_kh_RachBank.SelectedIndex >= 0 AndAlso Form1.WersjaUprawenien < 240 Then
+        If cmb_kh_RachBank.Enabled AndAlso cmb_kh_RachBank.SelectedIndex > 0 AndAlso Form1.WersjaUprawenien < 240 Then
             blad("Możliwość obsługi numeru rachunku bankowego per kontrahent wymaga zakupienia aktualizacji programu." & NewLine(1) & "Zmiany nie zostały zapisane", Nothing, Nothing, Nothing)
             Exit Sub
         End If
