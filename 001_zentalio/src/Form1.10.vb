@@ -244,7 +244,7 @@ uzupelnijdane:
                     If Not (IsDBNull(Dok.OdbiorcaId)) AndAlso Not (Dok.OdbiorcaId Is Nothing) Then
                         ' If the recipient NIP cannot be read, NIPODB is reset to an empty string
                         ' so the cleanup below never sees a partial value.
-                        If Not (Wspolne_RALSAZA.sql_Select_Value(Myconn.SqlConn, True, NIPODB, "SELECT adr_NIP FROM dbo.adr_Ewid WHERE adr_TypAdresu=1 AND adr_IdObiektu=" & CInt(Dok.OdbiorcaId).ToString, "adr_NIP", Nothing, Nothing, 1500)) Then
+                        If Not (Wspolne_RALSAZA.sql_Select_Value(Myconn.SqlConn, True, NIPODB, "SELECT adr_NIP FROM dbo.adr__Ewid WHERE adr_TypAdresu=1 AND adr_IdObiektu=" & CInt(Dok.OdbiorcaId).ToString, "adr_NIP", Nothing, Nothing, 1500)) Then
                             NIPODB = ""
                         End If
                         NIPODB = NIPODB.Replace("-", "").Replace(" ", "").Replace("PL", "")

@@ -219,7 +219,7 @@ Partial Public Class Form1
                     NIP = kons.NIP.ToString.Replace("-", "").Replace(" ", "").Replace("PL", "")
                     If Not IsDBNull(SuDok.OdbiorcaId) AndAlso SuDok.OdbiorcaId IsNot Nothing Then
                         Odbiorca = Wspolne_RALSAZA.sql_Select_Value(Myconn.SqlConn, True, NIPOdb,
-                                                "SELECT adr_NIP FROM dbo.adr_Ewid WHERE adr_TypAdresu=1 AND adr_IdObiektu=" +
+                                                "SELECT adr_NIP FROM dbo.adr__Ewid WHERE adr_TypAdresu=1 AND adr_IdObiektu=" +
                                                 SuDok.OdbiorcaId.ToString, "adr_NIP", Nothing, Nothing, 1500)
                         ' If the lookup fails, the recipient tax number is cleared so that no
                         ' partial value is compared below.

@@ -377,7 +377,7 @@ Partial Public Class Form1
                 ' Mapping rows match the line when glg_iParam3 equals its Lp. glg_KhId between 1
                 ' and 99998 is taken as the original order line number. glg_Status holds the
                 ' ordered quantity times 10000, so 125000 means 12.5; a negative value means
-                ' unknown (-1). If no row matches, poz_Jm stays empty.
+                ' unknown (-1). If no row matches, the line's Jm is converted below.
                 For Each PozDane As DataRow In rDaneZK.DTDaneMapowaniaDok.Rows
                     If PozDane("glg_iParam3") = poz_numer Then
                         If Not IsDBNull(PozDane("glg_KhId")) AndAlso PozDane("glg_KhId") > 0 AndAlso PozDane("glg_KhId") < 99999 Then
@@ -392,12 +392,13 @@ Partial Public Class Form1
                             ' With no stored unit, the line's Jm is converted and written back
                             ' into the mapping row. The logging loop reads glg_sParam1 again, so
                             ' it logs the converted unit.
-                            poz_Jm = sgt2ecod_jm(oPoz.Jm, nPozPoz)
+                            poz_Jm = sgt2ecod_jm(oPoz.Jm, rDaneZK.WersjaECOD)
                             PozDane("glg_sParam1") = poz_Jm
                             Exit For
                         End If
                     End If
                 Next
+                If String.IsNullOrEmpty(poz_Jm) Then poz_Jm = sgt2ecod_jm(oPoz.Jm, rDaneZK.WersjaECOD)
 
                 ' OrderLineNumber has five digits and falls back to the running line number, e.g.
                 ' 3 becomes 00003.

@@ -240,7 +240,7 @@ Partial Public Class Form1
             arkusz_FSEdi.Add("UNH+" & ssfp & "+INVOIC:D:96A:UN:EAN008")
             ' 384 marks a corrected invoice and 380 an invoice. Function code 7 marks a duplicate
             ' and 9 an original.
-            arkusz_FSEdi.Add("BGM+" & If(jest_KFS, "384", "380") & "+" & strEF(tekst1 & "+" & If(doc_Duplikat, "7", "9")))
+            arkusz_FSEdi.Add("BGM+" & If(jest_KFS, "384", "380") & "+" & strEF(tekst1) & "+" & If(doc_Duplikat, "7", "9"))
             Dim Data_konc As Date = DokDataZakonczeniaDostawy(oDoc.Identyfikator)
 
             ' For a duplicate, DTM+137 carries the duplicate date and DTM+3 the original issue
@@ -263,6 +263,16 @@ Partial Public Class Form1
             ' with two digits. Example: "PL 5261..." gives "52", so the segment is written.
             If IsNumeric(Strings.Left(pod_op.NIP.ToString.Replace("PL", "").Replace(" ", ""), 2)) Then
                 arkusz_FSEdi.Add("DTM+356:" & DateConvEdiF(Data_konc) & ":102")          'data dostawy
+            End If
+            'nowa sprawdzarka dla terminów płatności
+            If Not IsDBNull(oDoc.PlatnoscKredytKwota) AndAlso oDoc.PlatnoscKredytKwota <> 0 Then
+                ' A non-zero credit amount makes the credit term the due date, with code 42.
+                ' Otherwise the issue date is the due date, with code 10.
+                terminzam_daty = oDoc.PlatnoscKredytTermin
+                terminprz = 42
+            Else
+                terminzam_daty = oDoc.DataWystawienia
+                terminprz = 10
             End If
             arkusz_FSEdi.Add("PAI+1:14:" & terminprz.ToString())
 
@@ -312,17 +322,6 @@ Partial Public Class Form1
             ' The invoicee ILN falls back to the buyer ILN when it is blank.
             DodajDaneFirmy(arkusz_FSEdi, "IV", If(String.IsNullOrEmpty(DocInfZK.ILNInvoicee.Trim), DocInfZK.ILNBuyer, DocInfZK.ILNInvoicee), pod_op.NazwaPelna, pod_op.Ulica + IIf(String.IsNullOrEmpty(pod_op.NrDomu), "", " " + pod_op.NrDomu) + IIf(String.IsNullOrEmpty(pod_op.NrLokalu), "", "/" + pod_op.NrLokalu),
                            pod_op.KodPocztowy, pod_op.Miejscowosc, If(NIPinc1, "PL", "") & pod_op.NIP.ToString.Replace("-", "").Replace(" ", ""), If(IsDBNull(pod_op.Panstwo), "", PodajKodPanstwaISO3166(pod_op.Panstwo)), "", "", "", "", "")
-
-            'nowa sprawdzarka dla terminów płatności
-            If Not IsDBNull(oDoc.PlatnoscKredytKwota) AndAlso oDoc.PlatnoscKredytKwota <> 0 Then
-                ' A non-zero credit amount makes the credit term the due date, with code 42.
-                ' Otherwise the issue date is the due date, with code 10.
-                terminzam_daty = oDoc.PlatnoscKredytTermin
-                terminprz = 42
-            Else
-                terminzam_daty = oDoc.DataWystawienia
-                terminprz = 10
-            End If
 
             walutakod = obetnij(oDoc.WalutaSymbol, 3)
 
@@ -563,7 +562,7 @@ Partial Public Class Form1
                             End If
 
                             If Not String.IsNullOrEmpty(symbol) Then
-                                arkusz_FSEdi.Add("QTY+59:" & symbol & If(String.IsNullOrEmpty(kod_jm), "", ":" & sgt2ecod_jm(symbol, jm_typ)))
+                                arkusz_FSEdi.Add("QTY+59:" & symbol & If(String.IsNullOrEmpty(kod_jm), "", ":" & sgt2ecod_jm(kod_jm, jm_typ)))
                             End If
                         End If
 
@@ -839,7 +838,7 @@ Partial Public Class Form1
                                 End If
 
                                 If Not String.IsNullOrEmpty(symbol) Then
-                                    arkusz_FSEdi.Add("QTY+59:" & symbol & If(String.IsNullOrEmpty(kod_jm), "", ":" & sgt2ecod_jm(symbol, jm_typ)))
+                                    arkusz_FSEdi.Add("QTY+59:" & symbol & If(String.IsNullOrEmpty(kod_jm), "", ":" & sgt2ecod_jm(kod_jm, jm_typ)))
                                 End If
                             End If
 
@@ -1027,7 +1026,7 @@ Partial Public Class Form1
                         End If
 
                         If Not String.IsNullOrEmpty(symbol) Then
-                            arkusz_FSEdi.Add("QTY+59:" & symbol & If(String.IsNullOrEmpty(kod_jm), "", ":" & sgt2ecod_jm(symbol, jm_typ)))
+                            arkusz_FSEdi.Add("QTY+59:" & symbol & If(String.IsNullOrEmpty(kod_jm), "", ":" & sgt2ecod_jm(kod_jm, jm_typ)))
                         End If
                     End If
 

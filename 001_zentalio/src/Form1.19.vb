@@ -169,7 +169,7 @@ gr1:
 		' become hyphens. ns feeds both InvoiceNumber and the file name at 963, so both change
 		' together.
 		If WersjaUprawenien > 320 Then
-			If NIPZawarty(podmiot.Rows(0).Item("adr_nip").ToString.Trim.Replace("-", "").Replace(" ", "").Replace("PL", ""), KlientNIPFSKFSMyslnikShlash, "") Then
+			If NIPZawarty(KlientNIPFSKFSMyslnikShlash, podmiot.Rows(0).Item("adr_nip").ToString.Trim.Replace("-", "").Replace(" ", "").Replace("PL", ""), "") Then
 				ns = ns.Replace("/", "-")
 			End If
 		End If

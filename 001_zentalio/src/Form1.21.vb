@@ -379,7 +379,7 @@ Partial Public Class Form1
         Dim plik As String, plik2 As String
         Try
             'zapis xml
-            plik = IO.Path.Combine(export_path, "ZD " & DateConv(oDoc.DataWystawienia) & "_" & oDoc.NumerPelny.ToString.Replace("\", "_").Replace("/", "_").Replace("?", "_").Replace(" ", "_"))
+            plik = IO.Path.Combine(export_path, "ZD " & DateConv(oDoc.DataWystawienia) & "_" & oDoc.NumerPelny.ToString.Replace("\", "_").Replace("/", "_").Replace("?", "_").Replace(" ", "_").Replace(":", "_"))
             plik2 = plik
             ' An existing file is never overwritten: "_nowy" is appended until the name is free,
             ' e.g. x.xml, x_nowy.xml, x_nowy_nowy.xml.

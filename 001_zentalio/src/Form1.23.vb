@@ -194,7 +194,7 @@ Partial Public Class Form1
             ' qualified with 14.
             PozycjaLiniiStd.Add("UNB+UNOD:3+" & obetnijEF(konf.VStr4.Trim(), 13) & ":14+" & obetnijEF(If(String.IsNullOrEmpty(BuyerILN), DocInfZK.ILNBuyer, BuyerILN), 13) & ":14+" & Date.Now.ToString("yyMMdd") & ":" & Date.Now.ToString("HHmm") & "+" & time_stamp)
             PozycjaLiniiStd.Add("UNH+" & time_stamp1 + "+ORDRSP:D:96A:UN:EAN006")
-            PozycjaLiniiStd.Add("BGM+231+" & NumerPelnyObciety(oDoc.NumerPelny.ToString, oKh_Zamaw.NIP.ToString, oKh_Potw.NIP.ToString) & "+29")
+            PozycjaLiniiStd.Add("BGM+231+" & strEF(NumerPelnyObciety(oDoc.NumerPelny.ToString, oKh_Zamaw.NIP.ToString, oKh_Potw.NIP.ToString)) & "+29")
             PozycjaLiniiStd.Add("DTM+137:" & DateConvEdiF(doc_ZamDT) & ":102")
             PozycjaLiniiStd.Add("DTM+63:" & DateConvEdiF(potw_Zam_DT) & ":102")
             'Nagłówkowy znacznik uwag:
@@ -517,8 +517,8 @@ Partial Public Class Form1
         Try
             If tmpWarunekEksportuDodOpisowych = True AndAlso Not oDoc Is Nothing Then 'sprawdzanie extra na braki i puste identyfikatory- bez tego to się wysypuje
 
-                ' Only documents of type 2 are logged for later invoicing.
-                If Not IsDBNull(oDoc.Identyfikator) AndAlso Not oDoc.Identyfikator Is Nothing AndAlso oDoc.Typ = 2 Then
+                ' Only orders (type 16) are logged for later invoicing.
+                If Not IsDBNull(oDoc.Identyfikator) AndAlso Not oDoc.Identyfikator Is Nothing AndAlso oDoc.Typ = 16 Then
                     Dim id As Integer = oDoc.Identyfikator
                     'Kod ILN nabywcy (po zdefiniowaniu).
                     Dim tmpBy As String = SpakujILN(DocInfZK.ILNBuyer, DocInfZK.ILNBuyerHQ, DocInfZK.ILNDeliveryPoint, DocInfZK.ILNInvoicee, DocInfZK.ILNInvoiceeNIP)

@@ -300,7 +300,7 @@ Partial Public Class Form1
                             ' A unit taken from the mapping row is kept as it is. Otherwise the
                             ' Sfera unit is converted and written back into the mapping row, which
                             ' changes the caller's DocInfZK table. If no row matches the line, the
-                            ' unit stays empty.
+                            ' Sfera unit is converted below.
                             If Not String.IsNullOrEmpty(OrderedUnitOfMeasure) Then Exit For
 
                             OrderedUnitOfMeasure = sgt2ecod_jm(positem.Jm, wersjaECOD)
@@ -310,6 +310,7 @@ Partial Public Class Form1
                         End If
                     End If
                 Next
+                If String.IsNullOrEmpty(OrderedUnitOfMeasure) Then OrderedUnitOfMeasure = sgt2ecod_jm(positem.Jm, wersjaECOD)
 
                 lineitemNode = bodyNode.AppendChild(xmlDoc.CreateElement("Line"))
                 itemNode = lineitemNode.AppendChild(xmlDoc.CreateElement("Line-Item"))
@@ -472,9 +473,9 @@ Partial Public Class Form1
 
 
         Try
-            ' Backslash, slash, question mark and space in the document number become "_", so "ZK
-            ' 7/A" becomes "ZK_7_A".
-            xmlNazwaPliku = Path.Combine(export_catalog, "ZK " + DateConv(CDate(oDoc.DataWystawienia)) + "_" + oDoc.NumerPelny.ToString.Replace("\", "_").Replace("/", "_").Replace("?", "_").Replace(" ", "_"))
+            ' Backslash, slash, question mark, space and colon in the document number become "_",
+            ' so "ZK 7/A" becomes "ZK_7_A".
+            xmlNazwaPliku = Path.Combine(export_catalog, "ZK " + DateConv(CDate(oDoc.DataWystawienia)) + "_" + oDoc.NumerPelny.ToString.Replace("\", "_").Replace("/", "_").Replace("?", "_").Replace(" ", "_").Replace(":", "_"))
             ' An existing file is never overwritten. "_nowy" is appended until the name is free,
             ' so x.xml, then x_nowy.xml, then x_nowy_nowy.xml.
             While File.Exists(xmlNazwaPliku + ".xml")

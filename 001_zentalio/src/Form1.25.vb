@@ -278,6 +278,7 @@ Partial Public Class Form1
         ' A document that fails to load aborts the whole run. Rows already generated earlier in
         ' this run stay in the list, because the removal step below is never reached.
         For k = 0 To DGVdane.Rows.Count - 1
+            If Demo And k > 1 Then Exit For
             Try
                 gen = OSF.DokManager.WczytajDokument(DGVdane.Rows(k).Cells("do_id_org").Value)
             Catch ex As Exception
@@ -363,6 +364,8 @@ Partial Public Class Form1
                 Next
             End While
         Next
+        ' Under Mono the grid keeps a row for a deleted one; the refresh rebuilds its rows.
+        CType(BindingContext(DTdokumenty), CurrencyManager).Refresh()
     End Sub
 
     ''' <summary>
@@ -434,6 +437,7 @@ Partial Public Class Form1
 
         If blad Then Return False
         For k = 0 To DGVdane.Rows.Count - 1
+            If Demo And k > 1 Then Exit For
             Try
                 gen = OSF.DokManager.WczytajDokument(DGVdane.Rows(k).Cells("do_id_org").Value)
             Catch ex As Exception

@@ -79,6 +79,7 @@ Partial Public Class Form1
         If wyst_blad Then Return False
 
         For il_rob = 0 To DGVdane.Rows.Count - 1
+            If Demo And il_rob > 1 Then Exit For
 
             ' A document that cannot be loaded ends the whole run. Documents already written in
             ' this run are then not passed to SkasujDokumentyWyslanePoprawnie.
@@ -192,6 +193,7 @@ Partial Public Class Form1
         If wyst_blad Then Return False
 
         For il_rob = 0 To DGVdane.Rows.Count - 1
+            If Demo And il_rob > 1 Then Exit For
 
             Try
                 doc = OSF.DokManager.WczytajDokument(DGVdane.Rows(il_rob).Cells("do_id_org").Value)
@@ -307,6 +309,7 @@ Partial Public Class Form1
         If wyst_blad Then Return False
 
         For il_rob = 0 To DGVdane.Rows.Count - 1
+            If Demo And il_rob > 1 Then Exit For
 
             Try
                 doc = OSF.DokManager.WczytajDokument(DGVdane.Rows(il_rob).Cells("do_id_org").Value)

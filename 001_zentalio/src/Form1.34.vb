@@ -241,7 +241,9 @@ BladPakYszDokObcby:
     End Sub
 
     Private Sub dane_Enter(sender As Object, e As DataGridViewCellEventArgs) Handles DGVdane.CellEnter
-        If e.RowIndex >= 0 Then
+        ' Mono's grid enters a row while it removes a deleted one, before its rows follow the table:
+        ' a row past the table's end has no data.
+        If e.RowIndex >= 0 AndAlso DGVdane.Rows(e.RowIndex).DataBoundItem IsNot Nothing Then
             If RB_AW_Wysylka.Checked Or RB_FS_OUT.Checked Or RB_KFS_OUT.Checked Then
                 Dim drv As DataGridViewRow = DGVdane.Rows(e.RowIndex)
                 ' A value of only whitespace counts as empty.

@@ -3,7 +3,8 @@
 ' dok_Vat of the SQL Server stand-in's database.
 '   dok_Typ: 1 FZ, 2 FS, 5 KFZ, 6 KFS, 11 WZ, 15 ZD, 16 ZK. NumerPelny is "<symbol> <n>/<year>",
 '   numbered per type and year of the issue date.
-'   Header values the database may hold as NULL come back as DBNull (ids, dates, texts).
+'   Header values the database may hold as NULL come back as DBNull (ids, dates, texts), except
+'   Uwagi: the callers read it as text (CStr, String parameters), so NULL comes back as "".
 '   A line's quantity IloscJm is in the line's unit Jm; dok_Pozycja.ob_Ilosc holds it, and Ilosc
 '   is it in the product's basic unit (times tw_JednMiary.jm_Przelicznik). Prices are per Jm.
 '   Corrections (KFZ, KFS): each line holds the values before and after (...PoKorekcie); the
@@ -52,7 +53,7 @@ Namespace InsERT
         Public Property DataOtrzymania As Object = DBNull.Value
         Public Property DataZakonczeniaDostawy As Object = DBNull.Value
         Public Property TerminRealizacji As Object = DBNull.Value
-        Public Property Uwagi As Object = DBNull.Value
+        Public Property Uwagi As Object = ""
         Public Property WalutaSymbol As String = "PLN"
         Public Property KursCenyDataKursu As Object = DBNull.Value
         Public Property PoziomCenyId As Object = DBNull.Value
@@ -485,7 +486,7 @@ Namespace InsERT
             d.mWystawil = r("dok_Wystawil")
             d.StatusDokumentu = CType(CInt(r("dok_Status")), SubiektDokumentStatusEnum)
             d.mKatId = r("dok_KatId")
-            d.Uwagi = r("dok_Uwagi")
+            d.Uwagi = Sesja.Tekst(r("dok_Uwagi"))
             d.mRodzajOperacjiVat = CInt(r("dok_RodzajOperacjiVat"))
             d.WalutaSymbol = Sesja.Tekst(r("dok_Waluta"))
             d.mWalutaKurs = Sesja.Kwota(r("dok_WalutaKurs"))

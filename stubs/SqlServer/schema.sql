@@ -628,7 +628,7 @@ INSERT INTO kh__Kontrahent (kh_Id, kh_Symbol, kh_Rodzaj, kh_IdGrupa, kh_Cena, kh
     (1, 'SIEC-MARKET', 1, NULL, 2,    0, 'edi@siec-market.example',  NULL, '5901234000017', '5901234000017', '100234'),
     (2, 'MARKET-KRK',  1, NULL, 2,    0, 'sklep12@siec-market.example', NULL, NULL,         '5901234000024', NULL),
     (3, 'DELTA',       1, NULL, 1,    1, 'biuro@delta.example',      NULL, '5905555000015', '5905555000022', 'DOST-0007'),
-    (4, 'ALFA',        2, NULL, NULL, 0, 'zamowienia@alfa.example',  NULL, '5907777000019', NULL,            NULL),
+    (4, 'ALFA',        2, NULL, NULL, 0, 'zamowienia@alfa.example',  NULL, '5907777000019', '5907777000026', NULL),
     (5, 'BETA',        2, NULL, NULL, 0, 'biuro@beta-import.example', NULL, '5908888000011', NULL,           NULL);
 
 INSERT INTO kh_parametrG (khp_Id, khp_Nazwa1, khp_Nazwa2, khp_Nazwa3, khp_Nazwa4, khp_Nazwa5, khp_Nazwa6, khp_Nazwa7, khp_Nazwa8)
