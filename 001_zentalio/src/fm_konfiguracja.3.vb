@@ -195,6 +195,8 @@ Partial Public Class fm_konfiguracja
                 End With
                 ' Set the new access settings.
                 di.SetAccessControl(dSecurity)
+            Catch ex As PlatformNotSupportedException
+                ' No access lists on this platform (Mono): the folder stays as it was created.
             Catch ex As Exception
                 blad("Blad tworzenia katalogu plikow konfiguracyjnych: " & xml_konfig_dir, ex, Nothing, Nothing)
                 End
