@@ -6,7 +6,7 @@
 ''' </summary>
 Friend Class Marshal
     Public Shared Function ReleaseComObject(o As Object) As Integer
-        If System.Runtime.InteropServices.Marshal.IsComObject(o) Then Return Marshal.ReleaseComObject(o)
+        If System.Runtime.InteropServices.Marshal.IsComObject(o) Then Return System.Runtime.InteropServices.Marshal.ReleaseComObject(o)
         Return 0
     End Function
 End Class

@@ -10,6 +10,15 @@ namespace fenrerex
     public partial class Wspolne_RALSAZA
     {
         /// <summary>
+        /// The program's XML configuration file:
+        /// CommonApplicationData\RALSAZA\&lt;Reg_Proj_XML&gt;\&lt;reg_proj_xml&gt;.xml.
+        /// </summary>
+        public static string PlikKonfiguracjiXml(string Reg_Proj_XML)
+        {
+            return Path.Combine(Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RALSAZA"), Reg_Proj_XML), Reg_Proj_XML.ToLower() + ".xml");
+        }
+
+        /// <summary>
         /// Login window: the operator is chosen from the ERP's operators (dbo.pd_Uzytkownik) and
         /// logs in with the password kept there. The operator chosen last is remembered in the
         /// program's XML configuration file (CommonApplicationData\RALSAZA\&lt;program&gt;\&lt;program&gt;.xml,
@@ -194,11 +203,6 @@ namespace fenrerex
                 Myconn.GTUserHaslo = Haslo ?? "";
             }
 
-            private string PlikXml()
-            {
-                return Path.Combine(Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RALSAZA"), Reg_Proj_XML), Reg_Proj_XML.ToLower() + ".xml");
-            }
-
             /// <summary>
             /// The operator id remembered in the XML file, -1 when there is none.
             /// </summary>
@@ -207,10 +211,11 @@ namespace fenrerex
                 int functionReturnValue = -1;
                 try
                 {
-                    if (Reg_Proj_XML.Length > 0 && File.Exists(PlikXml()))
+                    string plik = PlikKonfiguracjiXml(Reg_Proj_XML);
+                    if (Reg_Proj_XML.Length > 0 && File.Exists(plik))
                     {
                         XmlDocument xmlDoc = new XmlDocument();
-                        xmlDoc.Load(PlikXml());
+                        xmlDoc.Load(plik);
                         XmlNode n = xmlDoc.SelectSingleNode("/" + Reg_Proj_XML + "/Konfiguracja/GT_UserId");
                         if (n != null && !int.TryParse(n.InnerText.Trim(), out functionReturnValue))
                             functionReturnValue = -1;
@@ -234,7 +239,7 @@ namespace fenrerex
                     return;
                 try
                 {
-                    string plik = PlikXml();
+                    string plik = PlikKonfiguracjiXml(Reg_Proj_XML);
                     XmlDocument xmlDoc = new XmlDocument();
                     if (File.Exists(plik))
                         xmlDoc.Load(plik);

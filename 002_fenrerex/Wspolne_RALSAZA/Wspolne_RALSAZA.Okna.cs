@@ -14,11 +14,7 @@ namespace fenrerex
         {
             if (Kontrolka == null || Tip == null)
                 return;
-            Tip.Hide(Kontrolka);
-            if (UkryjPoCzasie)
-                Tip.Show(Tekst, Kontrolka, 0, Kontrolka.Height, (int)(Sekundy * 1000));
-            else
-                Tip.Show(Tekst, Kontrolka, 0, Kontrolka.Height);
+            PokazTip(Tip, Tekst, Kontrolka, 0, Kontrolka.Height, UkryjPoCzasie, Sekundy);
         }
 
         /// <summary>
@@ -48,11 +44,19 @@ namespace fenrerex
             Rectangle r = Rectangle.Empty;
             if (Komorka != null && Komorka.RowIndex >= 0 && Komorka.ColumnIndex >= 0)
                 r = Grid.GetCellDisplayRectangle(Komorka.ColumnIndex, Komorka.RowIndex, false);
-            Tip.Hide(Grid);
+            PokazTip(Tip, Tekst, Grid, r.X, r.Bottom, UkryjPoCzasie, Sekundy);
+        }
+
+        /// <summary>
+        /// Shows the tip at (x, y) of the control, in place of the one shown there before.
+        /// </summary>
+        private static void PokazTip(ToolTip Tip, string Tekst, Control Kontrolka, int x, int y, bool UkryjPoCzasie, decimal Sekundy)
+        {
+            Tip.Hide(Kontrolka);
             if (UkryjPoCzasie)
-                Tip.Show(Tekst, Grid, r.X, r.Bottom, (int)(Sekundy * 1000));
+                Tip.Show(Tekst, Kontrolka, x, y, (int)(Sekundy * 1000));
             else
-                Tip.Show(Tekst, Grid, r.X, r.Bottom);
+                Tip.Show(Tekst, Kontrolka, x, y);
         }
 
         /// <summary>

@@ -26,7 +26,9 @@ namespace fenrerex
 
         /// <summary>
         /// A custom field as the program lists it: its id, the name shown, the column that holds
-        /// its value (PoleSQL) and its kind (TypPola).
+        /// its value (PoleSQL) and its kind (TypPola). The program passes the query of an SQL
+        /// list and the visibility too (SqlSlownik, Widoczne); nothing reads them back, so they
+        /// are not kept.
         /// </summary>
         public class PolaWlasne
         {
@@ -34,9 +36,6 @@ namespace fenrerex
             public string NazwaPola;
             public string PoleSQL;
             public int TypPola;
-            /// <summary>The query of the list for a field chosen from an SQL list.</summary>
-            public string SqlSlownik;
-            public bool Widoczne;
 
             public PolaWlasne(int IDPola, string NazwaPola, string PoleSQL, int TypPola, string SqlSlownik, bool Widoczne)
             {
@@ -44,8 +43,6 @@ namespace fenrerex
                 this.NazwaPola = NazwaPola;
                 this.PoleSQL = PoleSQL;
                 this.TypPola = TypPola;
-                this.SqlSlownik = SqlSlownik;
-                this.Widoczne = Widoczne;
             }
         }
 

@@ -50,17 +50,8 @@ Namespace fenrerex
         ''' KolumnaTekst) and chooses the option WybraneIdOpcji when it is among them.
         ''' </summary>
         Public Function Dodaj(ByVal conn As SqlConnection, ByVal sql As String, ByVal KolumnaId As String, ByVal KolumnaTekst As String, Optional ByVal WybraneIdOpcji As Integer = IdBrakWyboru) As Boolean
-            Dim dt As New DataTable
-            Try
-                Using cmd As New SqlCommand(sql, conn)
-                    Using da As New SqlDataAdapter(cmd)
-                        da.Fill(dt)
-                    End Using
-                End Using
-            Catch ex As Exception
-                Wspolne_RALSAZA.blad("Błąd odczytu listy opcji.", ex, conn, Nothing)
-                Return False
-            End Try
+            Dim dt As DataTable = GT_BAZY_DANYCH.CzytajTabele(conn, sql, "Błąd odczytu listy opcji.")
+            If dt Is Nothing Then Return False
             For Each rw As DataRow In dt.Rows
                 DodajOpcje(CInt(rw(KolumnaId)), If(IsDBNull(rw(KolumnaTekst)), "", rw(KolumnaTekst).ToString))
             Next

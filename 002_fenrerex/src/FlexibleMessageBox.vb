@@ -65,10 +65,6 @@ Namespace JR.Utils.GUI.Forms
                         Return SystemIcons.Question
                     Case MessageBoxIcon.Information ' = Asterisk
                         Return SystemIcons.Information
-                    Case MessageBoxIcon.Warning ' = Exclamation
-                        Return SystemIcons.Warning
-                    Case MessageBoxIcon.Error ' = Hand, Stop
-                        Return SystemIcons.Error
                     Case Else
                         Return Nothing
                 End Select
@@ -129,48 +125,24 @@ Namespace JR.Utils.GUI.Forms
 
             Private Sub DodajPrzyciski(ByVal buttons As MessageBoxButtons, ByVal defaultButton As MessageBoxDefaultButton)
                 Dim lista As New List(Of Button)
+                ' The callers ask for OK or Yes/No.
                 Select Case buttons
                     Case MessageBoxButtons.OK
                         lista.Add(NowyPrzycisk("OK", DialogResult.OK))
-                    Case MessageBoxButtons.OKCancel
-                        lista.Add(NowyPrzycisk("OK", DialogResult.OK))
-                        lista.Add(NowyPrzycisk("Anuluj", DialogResult.Cancel))
                     Case MessageBoxButtons.YesNo
                         lista.Add(NowyPrzycisk("&Tak", DialogResult.Yes))
                         lista.Add(NowyPrzycisk("&Nie", DialogResult.No))
-                    Case MessageBoxButtons.YesNoCancel
-                        lista.Add(NowyPrzycisk("&Tak", DialogResult.Yes))
-                        lista.Add(NowyPrzycisk("&Nie", DialogResult.No))
-                        lista.Add(NowyPrzycisk("Anuluj", DialogResult.Cancel))
-                    Case MessageBoxButtons.RetryCancel
-                        lista.Add(NowyPrzycisk("&Ponów", DialogResult.Retry))
-                        lista.Add(NowyPrzycisk("Anuluj", DialogResult.Cancel))
-                    Case MessageBoxButtons.AbortRetryIgnore
-                        lista.Add(NowyPrzycisk("&Przerwij", DialogResult.Abort))
-                        lista.Add(NowyPrzycisk("&Ponów", DialogResult.Retry))
-                        lista.Add(NowyPrzycisk("&Ignoruj", DialogResult.Ignore))
                 End Select
                 ' Right to left flow: the last button is added first so the order reads left to right.
                 For i As Integer = lista.Count - 1 To 0 Step -1
                     pnButtons.Controls.Add(lista(i))
                 Next
 
-                ' As in the standard message box: Escape and the close box answer Cancel, or OK when
-                ' OK is the only button; without either the close box is hidden.
-                For Each b As Button In lista
-                    If b.DialogResult = DialogResult.Cancel Then Me.CancelButton = b
-                Next
-                If Me.CancelButton Is Nothing AndAlso lista.Count = 1 Then Me.CancelButton = lista(0)
-                If Me.CancelButton Is Nothing Then Me.ControlBox = False
+                ' As in the standard message box: Escape and the close box answer OK when OK is the
+                ' only button; with Yes/No the close box is hidden.
+                If lista.Count = 1 Then Me.CancelButton = lista(0) Else Me.ControlBox = False
 
-                Dim idx As Integer = 0
-                Select Case defaultButton
-                    Case MessageBoxDefaultButton.Button2
-                        idx = 1
-                    Case MessageBoxDefaultButton.Button3
-                        idx = 2
-                End Select
-                If idx >= lista.Count Then idx = 0
+                Dim idx As Integer = If(defaultButton = MessageBoxDefaultButton.Button2 AndAlso lista.Count > 1, 1, 0)
                 If lista.Count > 0 Then
                     Me.AcceptButton = lista(idx)
                     Me.ActiveControl = lista(idx)

@@ -146,19 +146,7 @@ Namespace GT_OTWARTE_DOKUMENTY
             End If
             sql &= " ORDER BY D.dok_DataWyst DESC, D.dok_Id DESC"
 
-            Dim dt As New DataTable
-            Try
-                Using cmd As New SqlCommand(sql, conn)
-                    cmd.Parameters.AddRange(par.ToArray)
-                    Using da As New SqlDataAdapter(cmd)
-                        da.Fill(dt)
-                    End Using
-                End Using
-            Catch ex As Exception
-                Wspolne_RALSAZA.blad("Błąd odczytu listy dokumentów.", ex, conn, Nothing)
-                Return Nothing
-            End Try
-            Return dt
+            Return GT_BAZY_DANYCH.CzytajTabele(conn, sql, "Błąd odczytu listy dokumentów.", Nothing, par)
         End Function
 
         ''' <summary>
@@ -166,7 +154,7 @@ Namespace GT_OTWARTE_DOKUMENTY
         ''' The "Dowolny" periods take their day, month or year from DataOd, "Dowolny okres" runs from
         ''' DataOd to DataDo.
         ''' </summary>
-        Friend Shared Function PodajOkres(ByVal Okres As Integer, ByVal DataOd As Date, ByVal DataDo As Date, ByRef od As Date, ByRef doWyl As Date) As Boolean
+        Private Shared Function PodajOkres(ByVal Okres As Integer, ByVal DataOd As Date, ByVal DataDo As Date, ByRef od As Date, ByRef doWyl As Date) As Boolean
             Dim dzis As Date = Date.Today
             Select Case Okres
                 Case 1 ' bieżący dzień

@@ -93,19 +93,6 @@ Namespace fenrerex
             Return True
         End Function
 
-        Private Function CzytajDane(ByVal sql As String, ByVal Parametry As List(Of SqlParameter)) As DataTable
-            Dim dt As New DataTable
-            Using cmd As New SqlCommand(sql, conn)
-                For Each p As SqlParameter In Parametry
-                    cmd.Parameters.Add(p)
-                Next
-                Using da As New SqlDataAdapter(cmd)
-                    da.Fill(dt)
-                End Using
-            End Using
-            Return dt
-        End Function
-
         Private Sub Szukaj()
             Dim slowa() As String = tx.Text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             If slowa.Length = 0 Then
@@ -116,14 +103,8 @@ Namespace fenrerex
             For i As Integer = 0 To slowa.Length - 1
                 par.Add(New SqlParameter("@w" & i.ToString, "%" & slowa(i) & "%"))
             Next
-            Dim dt As DataTable
-            Try
-                dt = CzytajDane(SqlSzukaj(slowa.Length), par)
-            Catch ex As Exception
-                Wspolne_RALSAZA.blad("Błąd wyszukiwania.", ex, conn, Nothing)
-                Exit Sub
-            End Try
-            PokazListe(dt)
+            Dim dt As DataTable = GT_BAZY_DANYCH.CzytajTabele(conn, SqlSzukaj(slowa.Length), "Błąd wyszukiwania.", Nothing, par)
+            If dt IsNot Nothing Then PokazListe(dt)
         End Sub
 
         Private Sub PokazListe(ByVal dt As DataTable)
@@ -227,18 +208,10 @@ Namespace fenrerex
         ''' <summary>
         ''' Makes the record with this id (or symbol) the preliminary choice, as if picked in the list.
         ''' </summary>
-        Private Function WybierzRekord(ByVal sql As String, ByVal p As SqlParameter) As Boolean
-            Dim dt As DataTable
-            Try
-                dt = CzytajDane(sql, New List(Of SqlParameter) From {p})
-            Catch ex As Exception
-                Wspolne_RALSAZA.blad("Błąd odczytu danych.", ex, conn, Nothing)
-                Return False
-            End Try
-            If dt.Rows.Count = 0 Then Return False
-            WyborWstepny(CInt(dt.Rows(0)(0)), PoleTekst(dt.Rows(0)(1)), PoleTekst(dt.Rows(0)(2)))
-            Return True
-        End Function
+        Private Sub WybierzRekord(ByVal sql As String, ByVal p As SqlParameter)
+            Dim dt As DataTable = GT_BAZY_DANYCH.CzytajTabele(conn, sql, "Błąd odczytu danych.", Nothing, {p})
+            If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then WyborWstepny(CInt(dt.Rows(0)(0)), PoleTekst(dt.Rows(0)(1)), PoleTekst(dt.Rows(0)(2)))
+        End Sub
 
         Private Sub tx_PreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs) Handles tx.PreviewKeyDown
             ' Enter and the arrows belong to the search; Escape too while the list is open.
@@ -290,14 +263,13 @@ Namespace fenrerex
 
         Private Sub F2()
             UkryjListe()
-            If F2Lista OrElse oSfera Is Nothing Then
-                If Not F2Lista Then Exit Sub
+            If F2Lista Then
                 Dim Symbol As String = ""
                 PoF2Lista(Symbol)
                 If tx IsNot Nothing AndAlso Not String.IsNullOrEmpty(Symbol) Then
                     WybierzRekord(SqlWgSymbolu(), New SqlParameter("@symbol", Symbol))
                 End If
-            Else
+            ElseIf oSfera IsNot Nothing Then
                 ' The ERP's editor runs on its own thread while this one keeps the window painted.
                 Dim NoweId As Integer = -1
                 Dim Blad As Exception = Nothing

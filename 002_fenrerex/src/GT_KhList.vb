@@ -37,17 +37,8 @@ Namespace GT_KONTRAHENCI
             If Not PokazZablokowanych Then sql &= " WHERE K.kh_Zablokowany=0"
             sql &= " ORDER BY A.adr_Nazwa, K.kh_Symbol"
 
-            Dim dt As New DataTable
-            Try
-                Using cmd As New SqlCommand(sql, conn, trans)
-                    Using da As New SqlDataAdapter(cmd)
-                        da.Fill(dt)
-                    End Using
-                End Using
-            Catch ex As Exception
-                Wspolne_RALSAZA.blad("Błąd odczytu listy kontrahentów.", ex, conn, Nothing)
-                Return wynik
-            End Try
+            Dim dt As DataTable = GT_BAZY_DANYCH.CzytajTabele(conn, sql, "Błąd odczytu listy kontrahentów.", trans)
+            If dt Is Nothing Then Return wynik
 
             Dim kol As New List(Of KeyValuePair(Of String, String))
             kol.Add(New KeyValuePair(Of String, String)("kh_Symbol", "Symbol"))
@@ -58,17 +49,11 @@ Namespace GT_KONTRAHENCI
             If PokazKodPocztowy Then kol.Add(New KeyValuePair(Of String, String)("KodPocztowy", "Kod pocztowy"))
             If PokazMiejscowosc Then kol.Add(New KeyValuePair(Of String, String)("Miejscowosc", "Miejscowość"))
 
-            Using fmL As New GT_ListaWyboru("Wybór kontrahenta", Not JedenWybor)
-                fmL.UstawDane(dt, "kh_Id", kol)
-                fmL.Szukaj = Szukaj
-                If fmL.ShowDialog(fm) = DialogResult.OK Then
-                    For Each id As Integer In fmL.WybraneId()
-                        Dim r As New StrKhResult
-                        r.KhId = id
-                        wynik.Add(r)
-                    Next
-                End If
-            End Using
+            For Each id As Integer In GT_ListaWyboru.Wybierz(fm, "Wybór kontrahenta", Not JedenWybor, dt, "kh_Id", kol, Szukaj)
+                Dim r As New StrKhResult
+                r.KhId = id
+                wynik.Add(r)
+            Next
             Return wynik
         End Function
     End Class

@@ -140,6 +140,20 @@ Namespace fenrerex
         End Sub
 
         ''' <summary>
+        ''' Shows the rows of Dane (as UstawDane does) over fm with Szukaj in the search box, and
+        ''' returns the ids of the chosen rows (an empty list when cancelled).
+        ''' </summary>
+        Friend Shared Function Wybierz(ByVal fm As Form, ByVal Tytul As String, ByVal WielokrotnyWybor As Boolean, ByVal Dane As DataTable, ByVal IdKolumna As String,
+                                       ByVal Kolumny As List(Of KeyValuePair(Of String, String)), ByVal Szukaj As String) As List(Of Integer)
+            Using fmL As New GT_ListaWyboru(Tytul, WielokrotnyWybor)
+                fmL.UstawDane(Dane, IdKolumna, Kolumny)
+                fmL.Szukaj = Szukaj
+                If fmL.ShowDialog(fm) = DialogResult.OK Then Return fmL.WybraneId()
+            End Using
+            Return New List(Of Integer)
+        End Function
+
+        ''' <summary>
         ''' Ids of the chosen rows, see the class.
         ''' </summary>
         Friend Function WybraneId() As List(Of Integer)
@@ -177,9 +191,13 @@ Namespace fenrerex
             Dim wynik As New List(Of Integer)
             If dt Is Nothing OrElse Not dt.Columns.Contains(KolumnaWybrany) Then Return wynik
             For Each rw As DataRow In dt.Rows
-                If Not IsDBNull(rw(KolumnaWybrany)) AndAlso CBool(rw(KolumnaWybrany)) Then wynik.Add(CInt(rw(KolumnaId)))
+                If Wybrany(rw(KolumnaWybrany)) Then wynik.Add(CInt(rw(KolumnaId)))
             Next
             Return wynik
+        End Function
+
+        Private Shared Function Wybrany(ByVal Znacznik As Object) As Boolean
+            Return Not IsDBNull(Znacznik) AndAlso CBool(Znacznik)
         End Function
 
         Private Sub Filtruj()
@@ -236,7 +254,7 @@ Namespace fenrerex
                     If WyborWielu AndAlso dgv.CurrentRow IsNot Nothing Then
                         e.Handled = True
                         Dim rv As DataRowView = DirectCast(dgv.CurrentRow.DataBoundItem, DataRowView)
-                        rv(KolumnaWybrany) = Not (Not IsDBNull(rv(KolumnaWybrany)) AndAlso CBool(rv(KolumnaWybrany)))
+                        rv(KolumnaWybrany) = Not Wybrany(rv(KolumnaWybrany))
                     End If
             End Select
         End Sub
@@ -245,7 +263,7 @@ Namespace fenrerex
             ' The tick box changes on a click in it.
             If WyborWielu AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex = 0 Then
                 Dim rv As DataRowView = DirectCast(dgv.Rows(e.RowIndex).DataBoundItem, DataRowView)
-                rv(KolumnaWybrany) = Not (Not IsDBNull(rv(KolumnaWybrany)) AndAlso CBool(rv(KolumnaWybrany)))
+                rv(KolumnaWybrany) = Not Wybrany(rv(KolumnaWybrany))
             End If
         End Sub
 

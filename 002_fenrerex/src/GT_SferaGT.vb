@@ -43,17 +43,7 @@ Namespace fenrerex
                 oGT.Operator = Myconn.GTUserId
                 oGT.OperatorHaslo = If(Myconn.GTUserHaslo, "")
                 oSGT = oGT.Uruchom()
-
-                Dim b As New SqlConnectionStringBuilder
-                b.DataSource = Myconn.SqlSrv
-                b.InitialCatalog = Myconn.SqlBaza
-                If Myconn.WinAuth Then
-                    b.IntegratedSecurity = True
-                Else
-                    b.UserID = Myconn.SqlLogin
-                    b.Password = Myconn.SqlHaslo
-                End If
-                PolaczenieStr = b.ConnectionString
+                PolaczenieStr = GT_BAZY_DANYCH.PolaczenieString(Myconn)
                 Return True
             Catch ex As Exception
                 oSGT = Nothing
@@ -101,13 +91,8 @@ Namespace fenrerex
         ''' <summary>The company's name (its address row, adr_TypAdresu 8).</summary>
         Public ReadOnly Property PodmiotNazwa As String
             Get
-                Using c As New SqlConnection(PolaczenieStr)
-                    c.Open()
-                    Using cmd As New SqlCommand("SELECT adr_Nazwa FROM dbo.adr__Ewid WHERE adr_TypAdresu=8 ORDER BY adr_Id", c)
-                        Dim w As Object = cmd.ExecuteScalar()
-                        Return If(w Is Nothing OrElse IsDBNull(w), "", CStr(w))
-                    End Using
-                End Using
+                Dim w As Object = Wartosc("SELECT adr_Nazwa FROM dbo.adr__Ewid WHERE adr_TypAdresu=8 ORDER BY adr_Id")
+                Return If(w Is Nothing OrElse IsDBNull(w), "", CStr(w))
             End Get
         End Property
 
@@ -117,16 +102,21 @@ Namespace fenrerex
         ''' </summary>
         Public ReadOnly Property AbonamentLiczbaDni As Integer
             Get
-                Using c As New SqlConnection(PolaczenieStr)
-                    c.Open()
-                    Using cmd As New SqlCommand("SELECT su_AbonamentDo FROM dbo.su_Parametr WHERE su_Id=1", c)
-                        Dim w As Object = cmd.ExecuteScalar()
-                        If w Is Nothing OrElse IsDBNull(w) Then Return 0
-                        Return Math.Max(0, CInt((CDate(w).Date - Date.Today).TotalDays))
-                    End Using
-                End Using
+                Dim w As Object = Wartosc("SELECT su_AbonamentDo FROM dbo.su_Parametr WHERE su_Id=1")
+                If w Is Nothing OrElse IsDBNull(w) Then Return 0
+                Return Math.Max(0, CInt((CDate(w).Date - Date.Today).TotalDays))
             End Get
         End Property
+
+        ''' <summary>The first value the query returns on the session's database.</summary>
+        Private Function Wartosc(ByVal sql As String) As Object
+            Using c As New SqlConnection(PolaczenieStr)
+                c.Open()
+                Using cmd As New SqlCommand(sql, c)
+                    Return cmd.ExecuteScalar()
+                End Using
+            End Using
+        End Function
 
         ''' <summary>
         ''' Brings the program's window (Okno, else the one given to SferaStart) to the front. The

@@ -35,17 +35,8 @@ Namespace GT_TOWARY
             If Not PokazZablokowane Then sql &= " WHERE T.tw_Zablokowany=0"
             sql &= " ORDER BY T.tw_Nazwa, T.tw_Symbol"
 
-            Dim dt As New DataTable
-            Try
-                Using cmd As New SqlCommand(sql, conn, trans)
-                    Using da As New SqlDataAdapter(cmd)
-                        da.Fill(dt)
-                    End Using
-                End Using
-            Catch ex As Exception
-                Wspolne_RALSAZA.blad("Błąd odczytu listy towarów.", ex, conn, Nothing)
-                Return wynik
-            End Try
+            Dim dt As DataTable = GT_BAZY_DANYCH.CzytajTabele(conn, sql, "Błąd odczytu listy towarów.", trans)
+            If dt Is Nothing Then Return wynik
 
             Dim kol As New List(Of KeyValuePair(Of String, String))
             kol.Add(New KeyValuePair(Of String, String)("tw_Symbol", "Symbol"))
@@ -55,17 +46,11 @@ Namespace GT_TOWARY
             If PokazSymbolDostawcy Then kol.Add(New KeyValuePair(Of String, String)("DostSymbol", "Symbol u dostawcy"))
             If PokazPKWiU Then kol.Add(New KeyValuePair(Of String, String)("PKWiU", "PKWiU"))
 
-            Using fmL As New GT_ListaWyboru("Wybór towaru", Not JedenWybor)
-                fmL.UstawDane(dt, "tw_Id", kol)
-                fmL.Szukaj = Szukaj
-                If fmL.ShowDialog(fm) = DialogResult.OK Then
-                    For Each id As Integer In fmL.WybraneId()
-                        Dim r As New StrTwResult
-                        r.twSymbol = dt.Select("tw_Id=" & id.ToString)(0)("tw_Symbol").ToString
-                        wynik.Add(r)
-                    Next
-                End If
-            End Using
+            For Each id As Integer In GT_ListaWyboru.Wybierz(fm, "Wybór towaru", Not JedenWybor, dt, "tw_Id", kol, Szukaj)
+                Dim r As New StrTwResult
+                r.twSymbol = dt.Select("tw_Id=" & id.ToString)(0)("tw_Symbol").ToString
+                wynik.Add(r)
+            Next
             Return wynik
         End Function
     End Class

@@ -4,7 +4,7 @@ Namespace GT_TOWARY
     ''' <summary>
     ''' Choice of the working warehouse on a LinkLabel: the label shows the chosen warehouse of
     ''' sl_Magazyn and a click on it opens a menu of all warehouses. After a change the registered
-    ''' procedures run and MagazynChanged is raised.
+    ''' procedures run.
     ''' </summary>
     Public Class GT_WyborMagazynu
 
@@ -16,8 +16,6 @@ Namespace GT_TOWARY
         Private lProcedury As New List(Of Action)
         Private menu As New ContextMenuStrip
 
-        Public Event MagazynChanged()
-
         ''' <summary>
         ''' Reads the warehouses, shows MagazynId on the label and lets a click on it change the
         ''' warehouse (unless ZablokujZmianeMagazynu). Returns False when the list can't be read.
@@ -27,17 +25,9 @@ Namespace GT_TOWARY
             conn = SqlConn
             _MagazynId = MagazynId
             ZablokujZmiane = ZablokujZmianeMagazynu
-            dtMagazyny = New DataTable
-            Try
-                Using cmd As New SqlCommand("SELECT mag_Id, mag_Symbol, mag_Nazwa FROM dbo.sl_Magazyn ORDER BY mag_Symbol", conn)
-                    Using da As New SqlDataAdapter(cmd)
-                        da.Fill(dtMagazyny)
-                    End Using
-                End Using
-            Catch ex As Exception
-                fenrerex.Wspolne_RALSAZA.blad("Błąd odczytu listy magazynów.", ex, conn, Nothing)
-                Return False
-            End Try
+            Dim dt As DataTable = GT_BAZY_DANYCH.CzytajTabele(conn, "SELECT mag_Id, mag_Symbol, mag_Nazwa FROM dbo.sl_Magazyn ORDER BY mag_Symbol", "Błąd odczytu listy magazynów.")
+            dtMagazyny = If(dt, New DataTable)
+            If dt Is Nothing Then Return False
             PokazMagazyn()
             Return True
         End Function
@@ -96,7 +86,6 @@ Namespace GT_TOWARY
             For Each p As Action In lProcedury
                 p.Invoke()
             Next
-            RaiseEvent MagazynChanged()
         End Sub
     End Class
 End Namespace

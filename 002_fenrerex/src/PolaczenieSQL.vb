@@ -3,7 +3,8 @@ Imports fenrerex
 
 Namespace GT_BAZY_DANYCH
     ''' <summary>
-    ''' Opening and closing the connection to the ERP database, and the program's session record.
+    ''' Opening and closing the connection to the ERP database, reading the rows of a query (for the
+    ''' library's pickers), and the program's session record.
     ''' </summary>
     Public Module PolaczenieSQL
 
@@ -14,16 +15,7 @@ Namespace GT_BAZY_DANYCH
         ''' the database can't be opened.
         ''' </summary>
         Public Function UstawSQL(ByRef Myconn As Wspolne_RALSAZA.StructBazaSQL_NonCOM, ByVal Reg_Proj As String, ByVal Okno As Form) As Boolean
-            Dim csb As New SqlConnectionStringBuilder
-            csb.DataSource = If(Myconn.SqlSrv, "")
-            csb.InitialCatalog = If(Myconn.SqlBaza, "")
-            If Myconn.WinAuth Then
-                csb.IntegratedSecurity = True
-            Else
-                csb.UserID = If(Myconn.SqlLogin, "")
-                csb.Password = If(Myconn.SqlHaslo, "")
-            End If
-            Myconn.ConnectionString = csb.ConnectionString
+            Myconn.ConnectionString = PolaczenieString(Myconn)
 
             Dim Kursor As Cursor = Nothing
             If Okno IsNot Nothing Then
@@ -43,6 +35,44 @@ Namespace GT_BAZY_DANYCH
                 If Okno IsNot Nothing Then Okno.Cursor = Kursor
             End Try
             Return True
+        End Function
+
+        ''' <summary>
+        ''' The connection string of Myconn's server, database and login (SQL login or Windows
+        ''' authentication, as WinAuth says).
+        ''' </summary>
+        Friend Function PolaczenieString(ByVal Myconn As Wspolne_RALSAZA.StructBazaSQL_NonCOM) As String
+            Dim csb As New SqlConnectionStringBuilder
+            csb.DataSource = If(Myconn.SqlSrv, "")
+            csb.InitialCatalog = If(Myconn.SqlBaza, "")
+            If Myconn.WinAuth Then
+                csb.IntegratedSecurity = True
+            Else
+                csb.UserID = If(Myconn.SqlLogin, "")
+                csb.Password = If(Myconn.SqlHaslo, "")
+            End If
+            Return csb.ConnectionString
+        End Function
+
+        ''' <summary>
+        ''' The rows the query returns on conn (trans: the transaction open on it, if any); Nothing
+        ''' after a read error, which is shown through blad with BladOpis.
+        ''' </summary>
+        Friend Function CzytajTabele(ByVal conn As SqlConnection, ByVal sql As String, ByVal BladOpis As String,
+                                     Optional ByVal trans As SqlTransaction = Nothing, Optional ByVal Parametry As IEnumerable(Of SqlParameter) = Nothing) As DataTable
+            Dim dt As New DataTable
+            Try
+                Using cmd As New SqlCommand(sql, conn, trans)
+                    If Parametry IsNot Nothing Then cmd.Parameters.AddRange(Parametry.ToArray)
+                    Using da As New SqlDataAdapter(cmd)
+                        da.Fill(dt)
+                    End Using
+                End Using
+            Catch ex As Exception
+                Wspolne_RALSAZA.blad(BladOpis, ex, conn, Nothing)
+                Return Nothing
+            End Try
+            Return dt
         End Function
 
         ''' <summary>

@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.IO
 Imports System.Xml
 
 Namespace fenrerex
@@ -19,7 +18,6 @@ Namespace fenrerex
         Private OpisLicencji As String = "Licencja nie była jeszcze sprawdzana."
         Private BazaSerwer As String = ""
         Private BazaNazwa As String = ""
-        Private _LicencjaZaktualizowanaWymaganyRestart As Boolean = False
 
         ''' <summary>
         ''' ProgramNumer and MinWersjaUprawnien name the program and the lowest rights version it
@@ -35,7 +33,7 @@ Namespace fenrerex
         ''' </summary>
         Public ReadOnly Property LicencjaZaktualizowanaWymaganyRestart As Boolean
             Get
-                Return _LicencjaZaktualizowanaWymaganyRestart
+                Return False
             End Get
         End Property
 

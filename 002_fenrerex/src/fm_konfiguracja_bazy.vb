@@ -67,21 +67,8 @@ Namespace GT_BAZY_DANYCH
         Private Sub InitializeComponent()
             Me.SuspendLayout()
 
-            lb_Serwer.Text = "Serwer SQL:"
-            lb_Serwer.Location = New Point(12, 15)
-            lb_Serwer.Size = New Size(110, 20)
-            tx_Serwer.Name = "tx_Serwer"
-            tx_Serwer.Location = New Point(130, 12)
-            tx_Serwer.Size = New Size(230, 20)
-            tx_Serwer.TabIndex = 0
-
-            lb_Baza.Text = "Baza danych:"
-            lb_Baza.Location = New Point(12, 43)
-            lb_Baza.Size = New Size(110, 20)
-            tx_Baza.Name = "tx_Baza"
-            tx_Baza.Location = New Point(130, 40)
-            tx_Baza.Size = New Size(230, 20)
-            tx_Baza.TabIndex = 1
+            UstawPole(lb_Serwer, "Serwer SQL:", tx_Serwer, "tx_Serwer", 12, 0)
+            UstawPole(lb_Baza, "Baza danych:", tx_Baza, "tx_Baza", 40, 1)
 
             rb_SQL.Name = "rb_SQL"
             rb_SQL.Text = "Logowanie SQL"
@@ -96,22 +83,9 @@ Namespace GT_BAZY_DANYCH
             rb_Windows.TabIndex = 3
             AddHandler rb_SQL.CheckedChanged, AddressOf rb_CheckedChanged
 
-            lb_Login.Text = "Użytkownik SQL:"
-            lb_Login.Location = New Point(12, 99)
-            lb_Login.Size = New Size(110, 20)
-            tx_Login.Name = "tx_Login"
-            tx_Login.Location = New Point(130, 96)
-            tx_Login.Size = New Size(230, 20)
-            tx_Login.TabIndex = 4
-
-            lb_Haslo.Text = "Hasło SQL:"
-            lb_Haslo.Location = New Point(12, 127)
-            lb_Haslo.Size = New Size(110, 20)
-            tx_Haslo.Name = "tx_Haslo"
-            tx_Haslo.Location = New Point(130, 124)
-            tx_Haslo.Size = New Size(230, 20)
+            UstawPole(lb_Login, "Użytkownik SQL:", tx_Login, "tx_Login", 96, 4)
+            UstawPole(lb_Haslo, "Hasło SQL:", tx_Haslo, "tx_Haslo", 124, 5)
             tx_Haslo.UseSystemPasswordChar = True
-            tx_Haslo.TabIndex = 5
 
             bt_OK.Name = "bt_OK"
             bt_OK.Text = "&OK"
@@ -136,6 +110,17 @@ Namespace GT_BAZY_DANYCH
             Me.Text = "Wybór bazy danych"
             Me.ResumeLayout(False)
             Me.PerformLayout()
+        End Sub
+
+        ''' <summary>A row of the window: the label on the left, the text box at height Y.</summary>
+        Private Shared Sub UstawPole(ByVal lb As Label, ByVal Tekst As String, ByVal tx As TextBox, ByVal Nazwa As String, ByVal Y As Integer, ByVal Tab As Integer)
+            lb.Text = Tekst
+            lb.Location = New Point(12, Y + 3)
+            lb.Size = New Size(110, 20)
+            tx.Name = Nazwa
+            tx.Location = New Point(130, Y)
+            tx.Size = New Size(230, 20)
+            tx.TabIndex = Tab
         End Sub
 
         ''' <summary>
@@ -217,12 +202,8 @@ Namespace GT_BAZY_DANYCH
             Return True
         End Function
 
-        Private Function PlikKonfiguracji() As String
-            Return Path.Combine(Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RALSAZA"), Reg_Proj_XML), Reg_Proj_XML.ToLower & ".xml")
-        End Function
-
         Private Function CzytajKonfiguracje() As Boolean
-            Dim Plik As String = PlikKonfiguracji()
+            Dim Plik As String = Wspolne_RALSAZA.PlikKonfiguracjiXml(Reg_Proj_XML)
             If Not File.Exists(Plik) Then Return True
             Try
                 Dim xmlDoc As New XmlDocument
@@ -251,7 +232,7 @@ Namespace GT_BAZY_DANYCH
         ''' Writes the chosen connection into the configuration file, keeping every other node in it.
         ''' </summary>
         Private Function ZapiszKonfiguracje() As Boolean
-            Dim Plik As String = PlikKonfiguracji()
+            Dim Plik As String = Wspolne_RALSAZA.PlikKonfiguracjiXml(Reg_Proj_XML)
             Try
                 Directory.CreateDirectory(Path.GetDirectoryName(Plik))
                 Dim xmlDoc As New XmlDocument
@@ -361,11 +342,9 @@ Namespace GT_BAZY_DANYCH
             Proba.WinAuth = rb_Windows.Checked
             Proba.SqlLogin = If(Proba.WinAuth, "", tx_Login.Text.Trim)
             Proba.SqlHaslo = If(Proba.WinAuth, "", tx_Haslo.Text)
-            If Not UstawSQL(Proba, Reg_Proj, Me) Then
-                ZamknijSQL(Proba.SqlConn)
-                Exit Sub
-            End If
+            Dim Otwarta As Boolean = UstawSQL(Proba, Reg_Proj, Me)
             ZamknijSQL(Proba.SqlConn)
+            If Not Otwarta Then Exit Sub
 
             SqlSrv = Proba.SqlSrv
             SqlBaza = Proba.SqlBaza

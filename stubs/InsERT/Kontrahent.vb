@@ -36,7 +36,7 @@ Namespace InsERT
         Friend Shared Function Wczytaj(ByVal s As Sesja, ByVal IdLubSymbol As Object) As Kontrahent
             Dim kh As DataTable, adr As DataTable
             Using c As SqlConnection = s.Polacz()
-                kh = Sesja.Tabela(c, Nothing, "SELECT kh_Id, kh_Symbol, kh_AdresDostawy, kh_Pole1, kh_Pole2, kh_Pole3, kh_Pole4, kh_Pole5, kh_Pole6, kh_Pole7, kh_Pole8 FROM dbo.kh__Kontrahent WHERE " & KontrahenciManager.SqlWarunek(IdLubSymbol), "@k", IdLubSymbol)
+                kh = Sesja.Tabela(c, Nothing, "SELECT kh_Id, kh_Symbol, kh_AdresDostawy, kh_Pole1, kh_Pole2, kh_Pole3, kh_Pole4, kh_Pole5, kh_Pole6, kh_Pole7, kh_Pole8 FROM dbo.kh__Kontrahent WHERE " & Sesja.WarunekIdLubSymbol("kh_", IdLubSymbol), "@k", IdLubSymbol)
                 If kh.Rows.Count = 0 Then
                     Throw New Exception("Brak kontrahenta " & Sesja.Tekst(IdLubSymbol) & " w bazie danych.")
                 End If

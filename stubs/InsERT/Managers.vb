@@ -45,16 +45,8 @@ Namespace InsERT
             mSesja = s
         End Sub
 
-        Friend Shared Function SqlWarunek(ByVal IdLubSymbol As Object) As String
-            If TypeOf IdLubSymbol Is String Then Return "kh_Symbol=@k"
-            Return "kh_Id=@k"
-        End Function
-
         Public Function Istnieje(ByVal IdLubSymbol As Object) As Boolean
-            If IdLubSymbol Is Nothing OrElse IsDBNull(IdLubSymbol) Then Return False
-            Using c As SqlConnection = mSesja.Polacz()
-                Return Not IsDBNull(Sesja.Wartosc(c, Nothing, "SELECT kh_Id FROM dbo.kh__Kontrahent WHERE " & SqlWarunek(IdLubSymbol), "@k", IdLubSymbol))
-            End Using
+            Return mSesja.Istnieje("kh__Kontrahent", "kh_", IdLubSymbol)
         End Function
 
         Public Function Wczytaj(ByVal IdLubSymbol As Object) As Kontrahent
@@ -79,16 +71,8 @@ Namespace InsERT
             mSesja = s
         End Sub
 
-        Friend Shared Function SqlWarunek(ByVal IdLubSymbol As Object) As String
-            If TypeOf IdLubSymbol Is String Then Return "tw_Symbol=@k"
-            Return "tw_Id=@k"
-        End Function
-
         Public Function Istnieje(ByVal IdLubSymbol As Object) As Boolean
-            If IdLubSymbol Is Nothing OrElse IsDBNull(IdLubSymbol) Then Return False
-            Using c As SqlConnection = mSesja.Polacz()
-                Return Not IsDBNull(Sesja.Wartosc(c, Nothing, "SELECT tw_Id FROM dbo.tw__Towar WHERE " & SqlWarunek(IdLubSymbol), "@k", IdLubSymbol))
-            End Using
+            Return mSesja.Istnieje("tw__Towar", "tw_", IdLubSymbol)
         End Function
 
         Public Function Wczytaj(ByVal IdLubSymbol As Object) As Towar

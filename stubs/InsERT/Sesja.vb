@@ -64,6 +64,23 @@ Namespace InsERT
         End Function
 
         ''' <summary>
+        ''' The condition naming a record (in the parameter @k) by its symbol when it is a string
+        ''' (column Prefiks & "Symbol"), else by its id (Prefiks & "Id"); Prefiks is e.g. "kh_".
+        ''' </summary>
+        Friend Shared Function WarunekIdLubSymbol(ByVal Prefiks As String, ByVal IdLubSymbol As Object) As String
+            If TypeOf IdLubSymbol Is String Then Return Prefiks & "Symbol=@k"
+            Return Prefiks & "Id=@k"
+        End Function
+
+        ''' <summary>True when Tabela holds the record named by its id or symbol (see WarunekIdLubSymbol).</summary>
+        Friend Function Istnieje(ByVal Tabela As String, ByVal Prefiks As String, ByVal IdLubSymbol As Object) As Boolean
+            If IdLubSymbol Is Nothing OrElse IsDBNull(IdLubSymbol) Then Return False
+            Using c As SqlConnection = Polacz()
+                Return Not IsDBNull(Wartosc(c, Nothing, "SELECT " & Prefiks & "Id FROM dbo." & Tabela & " WHERE " & WarunekIdLubSymbol(Prefiks, IdLubSymbol), "@k", IdLubSymbol))
+            End Using
+        End Function
+
+        ''' <summary>
         ''' Gives Ile new ids for Tabela (id column Kolumna) and returns the first one.
         ''' </summary>
         Friend Shared Function NoweId(ByVal c As SqlConnection, ByVal t As SqlTransaction, ByVal Tabela As String, ByVal Kolumna As String, Optional ByVal Ile As Integer = 1) As Integer

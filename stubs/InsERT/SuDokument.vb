@@ -107,8 +107,10 @@ Namespace InsERT
             End Get
         End Property
 
-        ''' <summary>The row of sl_StawkaVAT for a rate id (vat_Symbol, vat_Stawka).</summary>
-        ''' <summary>A rate given by its id (a number) or its symbol (a string, e.g. "zw").</summary>
+        ''' <summary>
+        ''' The row of sl_StawkaVAT (vat_Id, vat_Symbol, vat_Stawka) of a rate given by its id (a
+        ''' number) or its symbol (a string, e.g. "zw").
+        ''' </summary>
         Friend Function Stawka(ByVal IdLubSymbol As Object) As DataRow
             If mStawki Is Nothing Then
                 mStawki = New List(Of DataRow)
@@ -309,7 +311,7 @@ Namespace InsERT
             Dim r As DataRow = Stawka(VatId)
             Dim v As New SuVat(VatId, CStr(r("vat_Symbol")), CDec(r("vat_Stawka")), Rodzaj)
             v.WartoscNetto = Netto
-            v.WartoscVat = SuPozycja.Zaokr(Netto * v.VatProcent / 100D)
+            v.WartoscVat = SuPozycja.KwotaVat(Netto, v.VatProcent)
             v.WartoscBrutto = v.WartoscNetto + v.WartoscVat
             Return v
         End Function
@@ -528,25 +530,41 @@ Namespace InsERT
         End Sub
     End Class
 
-    ''' <summary>The lines of a document: Item(1) .. Item(Liczba).</summary>
-    Public Class SuPozycje
+    ''' <summary>A list of a document (its lines, its VAT summary): Item(1) .. Item(Liczba).</summary>
+    Public MustInherit Class SuLista(Of T)
         Implements IEnumerable
 
-        Private ReadOnly mDok As SuDokument
+        Private ReadOnly mElementy As List(Of T)
 
-        Friend Sub New(ByVal Dok As SuDokument)
-            mDok = Dok
+        Friend Sub New(ByVal Elementy As List(Of T))
+            mElementy = Elementy
         End Sub
 
         Public ReadOnly Property Liczba As Integer
             Get
-                Return mDok.Linie.Count
+                Return mElementy.Count
             End Get
         End Property
 
-        Public Function Item(ByVal Indeks As Integer) As SuPozycja
-            Return mDok.Linie(Indeks - 1)
+        Public Function Item(ByVal Indeks As Integer) As T
+            Return mElementy(Indeks - 1)
         End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return mElementy.ToList().GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>The lines of a document.</summary>
+    Public Class SuPozycje
+        Inherits SuLista(Of SuPozycja)
+
+        Private ReadOnly mDok As SuDokument
+
+        Friend Sub New(ByVal Dok As SuDokument)
+            MyBase.New(Dok.Linie)
+            mDok = Dok
+        End Sub
 
         ''' <summary>
         ''' Adds a line for a product: its name, unit and VAT rate (of sale, or of purchase on
@@ -566,35 +584,15 @@ Namespace InsERT
             mDok.Linie.Add(p)
             Return p
         End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return mDok.Linie.ToList().GetEnumerator()
-        End Function
     End Class
 
-    ''' <summary>The VAT summary of a document: Item(1) .. Item(Liczba).</summary>
+    ''' <summary>The VAT summary of a document.</summary>
     Public Class SuPozycjeVat
-        Implements IEnumerable
-
-        Private ReadOnly mDok As SuDokument
+        Inherits SuLista(Of SuVat)
 
         Friend Sub New(ByVal Dok As SuDokument)
-            mDok = Dok
+            MyBase.New(Dok.Vaty)
         End Sub
-
-        Public ReadOnly Property Liczba As Integer
-            Get
-                Return mDok.Vaty.Count
-            End Get
-        End Property
-
-        Public Function Item(ByVal Indeks As Integer) As SuVat
-            Return mDok.Vaty(Indeks - 1)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return mDok.Vaty.ToList().GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>What to do with lines the stock cannot cover (the stand-in keeps no stock).</summary>

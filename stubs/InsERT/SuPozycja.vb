@@ -12,8 +12,6 @@ Namespace InsERT
         Private mUslJedn As Boolean = False
         Private mUslJednNazwa As String = ""
         Private mUslJednPKWiU As String = ""
-        Private mOpis As String = ""
-        Private mKodDostawy As String = ""
         Private mJm As String = ""
         Protected mPrzelicznik As Decimal = 1D
         Private mIloscJm As Decimal = 1D
@@ -36,8 +34,8 @@ Namespace InsERT
             mUslJedn = CBool(r("ob_UslJednorazowa"))
             mUslJednNazwa = Sesja.Tekst(r("ob_UslJednNazwa"))
             mUslJednPKWiU = Sesja.Tekst(r("ob_UslJednPKWiU"))
-            mOpis = Sesja.Tekst(r("ob_Opis"))
-            mKodDostawy = Sesja.Tekst(r("ob_KodDostawy"))
+            Opis = Sesja.Tekst(r("ob_Opis"))
+            KodDostawy = Sesja.Tekst(r("ob_KodDostawy"))
             mJm = Sesja.Tekst(r("ob_Jm"))
             mPrzelicznik = If(IsDBNull(r("jm_Przelicznik")), 1D, CDec(r("jm_Przelicznik")))
             mIloscJm = Sesja.Kwota(r("ob_Ilosc"))
@@ -62,6 +60,19 @@ Namespace InsERT
 
         Friend Shared Function Zaokr(ByVal x As Decimal) As Decimal
             Return Math.Round(x, 2, MidpointRounding.AwayFromZero)
+        End Function
+
+        ' The price and value formulas, the same before and after a correction.
+        Protected Shared Function PoRabacie(ByVal Cena As Decimal, ByVal Rabat As Decimal) As Decimal
+            Return Zaokr(Cena * (100D - Rabat) / 100D)
+        End Function
+
+        Protected Shared Function Brutto(ByVal Netto As Decimal, ByVal VatProc As Decimal) As Decimal
+            Return Zaokr(Netto * (100D + VatProc) / 100D)
+        End Function
+
+        Friend Shared Function KwotaVat(ByVal Netto As Decimal, ByVal VatProc As Decimal) As Decimal
+            Return Zaokr(Netto * VatProc / 100D)
         End Function
 
         ''' <summary>Base units in one unit Jm of the line's product (1 for its basic unit).</summary>
@@ -113,23 +124,9 @@ Namespace InsERT
             End Get
         End Property
 
-        Public Property Opis As String
-            Get
-                Return mOpis
-            End Get
-            Set(ByVal value As String)
-                mOpis = value
-            End Set
-        End Property
+        Public Property Opis As String = ""
 
-        Public Property KodDostawy As String
-            Get
-                Return mKodDostawy
-            End Get
-            Set(ByVal value As String)
-                mKodDostawy = value
-            End Set
-        End Property
+        Public Property KodDostawy As String = ""
 
         ''' <summary>
         ''' The unit of the line: the product's basic unit or one of its tw_JednMiary units. The
@@ -205,19 +202,19 @@ Namespace InsERT
 
         Public ReadOnly Property CenaNettoPoRabacie As Decimal
             Get
-                Return Zaokr(mCenaNetto * (100D - mRabat) / 100D)
+                Return PoRabacie(mCenaNetto, mRabat)
             End Get
         End Property
 
         Public ReadOnly Property CenaBruttoPrzedRabatem As Decimal
             Get
-                Return Zaokr(mCenaNetto * (100D + mVatProc) / 100D)
+                Return Brutto(mCenaNetto, mVatProc)
             End Get
         End Property
 
         Public ReadOnly Property CenaBruttoPoRabacie As Decimal
             Get
-                Return Zaokr(CenaNettoPoRabacie * (100D + mVatProc) / 100D)
+                Return Brutto(CenaNettoPoRabacie, mVatProc)
             End Get
         End Property
 
@@ -235,7 +232,7 @@ Namespace InsERT
 
         Public ReadOnly Property WartoscVatPoRabacie As Decimal
             Get
-                Return Zaokr(WartoscNettoPoRabacie * mVatProc / 100D)
+                Return KwotaVat(WartoscNettoPoRabacie, mVatProc)
             End Get
         End Property
 
@@ -262,7 +259,7 @@ Namespace InsERT
                 "@id, @dok, @doid, @lp, @tow, @usl, @uslnazwa, @uslpkwiu, @opis, @kod, @jm, @il, @cn, @cb, @rab, @cnr, @cbr, @wn, @wv, @wb, @vat, @proc, " &
                 "@prz, @ilk, @cnk, @cbk, @rabk, @cnrk, @cbrk, @wnk, @wvk, @wbk, @vatk, @prock)",
                 "@id", ObId, "@dok", DokId, "@doid", mDoId, "@lp", mLp, "@tow", mTowarId, "@usl", mUslJedn, "@uslnazwa", mUslJednNazwa, "@uslpkwiu", mUslJednPKWiU,
-                "@opis", mOpis, "@kod", mKodDostawy, "@jm", mJm, "@il", mIloscJm, "@cn", mCenaNetto, "@cb", CenaBruttoPrzedRabatem, "@rab", mRabat,
+                "@opis", Opis, "@kod", KodDostawy, "@jm", mJm, "@il", mIloscJm, "@cn", mCenaNetto, "@cb", CenaBruttoPrzedRabatem, "@rab", mRabat,
                 "@cnr", CenaNettoPoRabacie, "@cbr", CenaBruttoPoRabacie, "@wn", WartoscNettoPoRabacie, "@wv", WartoscVatPoRabacie, "@wb", WartoscBruttoPoRabacie,
                 "@vat", mVatId, "@proc", mVatProc,
                 "@prz", If(k Is Nothing, DBNull.Value, Sesja.IdLubNull(k.PrzyczynaKorektyId)),
@@ -383,19 +380,19 @@ Namespace InsERT
 
         Public ReadOnly Property CenaNettoPoRabaciePoKorekcie As Decimal
             Get
-                Return Zaokr(mCenaNettoPo * (100D - mRabatPo) / 100D)
+                Return PoRabacie(mCenaNettoPo, mRabatPo)
             End Get
         End Property
 
         Public ReadOnly Property CenaBruttoPrzedRabatemPoKorekcie As Decimal
             Get
-                Return Zaokr(mCenaNettoPo * (100D + mVatProcPo) / 100D)
+                Return Brutto(mCenaNettoPo, mVatProcPo)
             End Get
         End Property
 
         Public ReadOnly Property CenaBruttoPoRabaciePoKorekcie As Decimal
             Get
-                Return Zaokr(CenaNettoPoRabaciePoKorekcie * (100D + mVatProcPo) / 100D)
+                Return Brutto(CenaNettoPoRabaciePoKorekcie, mVatProcPo)
             End Get
         End Property
 
@@ -413,7 +410,7 @@ Namespace InsERT
 
         Public ReadOnly Property WartoscVatPoRabaciePoKorekcie As Decimal
             Get
-                Return Zaokr(WartoscNettoPoRabaciePoKorekcie * mVatProcPo / 100D)
+                Return KwotaVat(WartoscNettoPoRabaciePoKorekcie, mVatProcPo)
             End Get
         End Property
 

@@ -6,10 +6,6 @@ Namespace InsERT
     Public Class Towar
         Private ReadOnly mSesja As Sesja
         Private mId As Integer = 0
-        Private mSymbol As String = ""
-        Private mNazwa As String = ""
-        Private mOpis As String = ""
-        Private mUwagi As String = ""
         Private mVatId As Object = DBNull.Value
         Private mCena As Object = DBNull.Value
         Private ReadOnly mKody As TwKodyKreskowe
@@ -21,17 +17,17 @@ Namespace InsERT
         End Sub
 
         Friend Shared Function Wczytaj(ByVal s As Sesja, ByVal IdLubSymbol As Object) As Towar
-            Dim dt As DataTable = s.Tabela("SELECT tw_Id, tw_Symbol, tw_Nazwa, tw_Opis, tw_Uwagi, tw_PodstKodKresk, tw_IdVatSp FROM dbo.tw__Towar WHERE " & TowaryManager.SqlWarunek(IdLubSymbol), "@k", IdLubSymbol)
+            Dim dt As DataTable = s.Tabela("SELECT tw_Id, tw_Symbol, tw_Nazwa, tw_Opis, tw_Uwagi, tw_PodstKodKresk, tw_IdVatSp FROM dbo.tw__Towar WHERE " & Sesja.WarunekIdLubSymbol("tw_", IdLubSymbol), "@k", IdLubSymbol)
             If dt.Rows.Count = 0 Then
                 Throw New Exception("Brak towaru " & Sesja.Tekst(IdLubSymbol) & " w bazie danych.")
             End If
             Dim r As DataRow = dt.Rows(0)
             Dim t As New Towar(s)
             t.mId = CInt(r("tw_Id"))
-            t.mSymbol = Sesja.Tekst(r("tw_Symbol"))
-            t.mNazwa = Sesja.Tekst(r("tw_Nazwa"))
-            t.mOpis = Sesja.Tekst(r("tw_Opis"))
-            t.mUwagi = Sesja.Tekst(r("tw_Uwagi"))
+            t.Symbol = Sesja.Tekst(r("tw_Symbol"))
+            t.Nazwa = Sesja.Tekst(r("tw_Nazwa"))
+            t.Opis = Sesja.Tekst(r("tw_Opis"))
+            t.Uwagi = Sesja.Tekst(r("tw_Uwagi"))
             t.mVatId = r("tw_IdVatSp")
             t.mKody.Podstawowy = Sesja.Tekst(r("tw_PodstKodKresk"))
             Return t
@@ -43,41 +39,13 @@ Namespace InsERT
             End Get
         End Property
 
-        Public Property Symbol As String
-            Get
-                Return mSymbol
-            End Get
-            Set(ByVal value As String)
-                mSymbol = value
-            End Set
-        End Property
+        Public Property Symbol As String = ""
 
-        Public Property Nazwa As String
-            Get
-                Return mNazwa
-            End Get
-            Set(ByVal value As String)
-                mNazwa = value
-            End Set
-        End Property
+        Public Property Nazwa As String = ""
 
-        Public Property Opis As String
-            Get
-                Return mOpis
-            End Get
-            Set(ByVal value As String)
-                mOpis = value
-            End Set
-        End Property
+        Public Property Opis As String = ""
 
-        Public Property Uwagi As String
-            Get
-                Return mUwagi
-            End Get
-            Set(ByVal value As String)
-                mUwagi = value
-            End Set
-        End Property
+        Public Property Uwagi As String = ""
 
         ''' <summary>The VAT rate of the product (sl_StawkaVAT.vat_Id), for sale and purchase.</summary>
         Public Property VatId As Object
@@ -111,33 +79,32 @@ Namespace InsERT
         ''' back.
         ''' </summary>
         Public Sub Zapisz()
-            If String.IsNullOrEmpty(If(mSymbol, "").Trim) Then
+            If String.IsNullOrEmpty(If(Symbol, "").Trim) Then
                 Throw New Exception("Nie podano symbolu towaru.")
             End If
             Using c As SqlConnection = mSesja.Polacz()
                 Using t As SqlTransaction = c.BeginTransaction()
-                    If Not IsDBNull(Sesja.Wartosc(c, t, "SELECT tw_Id FROM dbo.tw__Towar WHERE tw_Symbol=@s AND tw_Id<>@id", "@s", mSymbol, "@id", mId)) Then
-                        Throw New Exception("Towar o symbolu " & mSymbol & " już istnieje.")
+                    If Not IsDBNull(Sesja.Wartosc(c, t, "SELECT tw_Id FROM dbo.tw__Towar WHERE tw_Symbol=@s AND tw_Id<>@id", "@s", Symbol, "@id", mId)) Then
+                        Throw New Exception("Towar o symbolu " & Symbol & " już istnieje.")
                     End If
                     If IsDBNull(mVatId) Then
                         mVatId = Sesja.Wartosc(c, t, "SELECT vat_Id FROM dbo.sl_StawkaVAT WHERE vat_CzyWidoczna=1 ORDER BY vat_Pozycja, vat_Id")
                     End If
                     Dim Kod As Object = Sesja.TekstLubNull(If(String.IsNullOrEmpty(mKody.Podstawowy), Nothing, mKody.Podstawowy))
+                    Dim Stawka As Decimal = Sesja.Kwota(Sesja.Wartosc(c, t, "SELECT vat_Stawka FROM dbo.sl_StawkaVAT WHERE vat_Id=@v", "@v", mVatId))
                     If mId = 0 Then
                         Dim Id As Integer = Sesja.NoweId(c, t, "tw__Towar", "tw_Id")
                         Sesja.Wykonaj(c, t, "INSERT INTO dbo.tw__Towar (tw_Id, tw_Symbol, tw_Nazwa, tw_Opis, tw_Uwagi, tw_JednMiary, tw_PodstKodKresk, tw_IdVatSp, tw_IdVatZak) " &
                                           "VALUES (@id, @s, @n, @o, @u, 'szt', @kk, @v, @v)",
-                                          "@id", Id, "@s", mSymbol, "@n", mNazwa, "@o", mOpis, "@u", mUwagi, "@kk", Kod, "@v", mVatId)
+                                          "@id", Id, "@s", Symbol, "@n", Nazwa, "@o", Opis, "@u", Uwagi, "@kk", Kod, "@v", mVatId)
                         Dim Netto As Decimal = If(IsDBNull(mCena), 0D, CDec(mCena))
-                        Dim Stawka As Decimal = Sesja.Kwota(Sesja.Wartosc(c, t, "SELECT vat_Stawka FROM dbo.sl_StawkaVAT WHERE vat_Id=@v", "@v", mVatId))
                         Sesja.Wykonaj(c, t, "INSERT INTO dbo.tw_Cena (tc_Id, tc_IdTowar, tc_CenaNetto1, tc_CenaBrutto1) VALUES (@tc, @id, @n, @b)",
                                           "@tc", Sesja.NoweId(c, t, "tw_Cena", "tc_Id"), "@id", Id, "@n", Netto, "@b", Math.Round(Netto * (100D + Stawka) / 100D, 2))
                         mId = Id
                     Else
                         Sesja.Wykonaj(c, t, "UPDATE dbo.tw__Towar SET tw_Symbol=@s, tw_Nazwa=@n, tw_Opis=@o, tw_Uwagi=@u, tw_PodstKodKresk=@kk, tw_IdVatSp=@v WHERE tw_Id=@id",
-                                          "@s", mSymbol, "@n", mNazwa, "@o", mOpis, "@u", mUwagi, "@kk", Kod, "@v", mVatId, "@id", mId)
+                                          "@s", Symbol, "@n", Nazwa, "@o", Opis, "@u", Uwagi, "@kk", Kod, "@v", mVatId, "@id", mId)
                         If Not IsDBNull(mCena) Then
-                            Dim Stawka As Decimal = Sesja.Kwota(Sesja.Wartosc(c, t, "SELECT vat_Stawka FROM dbo.sl_StawkaVAT WHERE vat_Id=@v", "@v", mVatId))
                             Sesja.Wykonaj(c, t, "UPDATE dbo.tw_Cena SET tc_CenaNetto1=@n, tc_CenaBrutto1=@b WHERE tc_IdTowar=@id",
                                               "@n", CDec(mCena), "@b", Math.Round(CDec(mCena) * (100D + Stawka) / 100D, 2), "@id", mId)
                         End If

@@ -50,7 +50,6 @@ Public Class Baza
     Public Shared ReadOnly Pl As CultureInfo = CultureInfo.GetCultureInfo("pl-PL")
 
     Private schemaVersion As Long = -1
-    Private ReadOnly colKinds As New Dictionary(Of String, HashSet(Of String))(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly tableCols As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly colTypes As New Dictionary(Of String, HashSet(Of String))(StringComparer.OrdinalIgnoreCase)
 
@@ -238,7 +237,6 @@ Public Class Baza
         Dim v = CLng(Query("PRAGMA schema_version", Nothing).Rows(0)(0))
         If v = schemaVersion Then Return
         schemaVersion = v
-        colKinds.Clear()
         tableCols.Clear()
         colTypes.Clear()
         Dim q As QueryResult
@@ -249,10 +247,6 @@ Public Class Baza
         End Try
         For Each r In q.Rows
             Dim t = Txt(r(0)), c = Txt(r(1))
-            Dim k = MapDeclType(Txt(r(2)))
-            Dim kind = If(k Is Nothing, "other", If(k.Kind = SqlKind.DateTime, "date", If(k.Kind = SqlKind.NVarChar, "text", "other")))
-            If Not colKinds.ContainsKey(c) Then colKinds(c) = New HashSet(Of String)
-            colKinds(c).Add(kind)
             If Not colTypes.ContainsKey(c) Then colTypes(c) = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             colTypes(c).Add(Txt(r(2)))
             If Not tableCols.ContainsKey(t) Then tableCols(t) = New List(Of String)
@@ -260,17 +254,21 @@ Public Class Baza
         Next
     End Sub
 
-    Private Function OnlyKind(name As String, kind As String) As Boolean
+    ' True when every column of that name (in any table) is of the kind.
+    Private Function OnlyKind(name As String, kind As SqlKind) As Boolean
         Dim s As HashSet(Of String) = Nothing
-        Return colKinds.TryGetValue(name, s) AndAlso s.Count = 1 AndAlso s.Contains(kind)
+        Return colTypes.TryGetValue(name, s) AndAlso s.All(Function(decl)
+                                                               Dim k = MapDeclType(decl)
+                                                               Return k IsNot Nothing AndAlso k.Kind = kind
+                                                           End Function)
     End Function
 
     Public Function IsDateColumn(name As String) As Boolean Implements ISchemaInfo.IsDateColumn
-        Return OnlyKind(name, "date")
+        Return OnlyKind(name, SqlKind.DateTime)
     End Function
 
     Public Function IsTextColumn(name As String) As Boolean Implements ISchemaInfo.IsTextColumn
-        Return OnlyKind(name, "text")
+        Return OnlyKind(name, SqlKind.NVarChar)
     End Function
 
     Public Function ColumnType(name As String) As String Implements ISchemaInfo.ColumnType
