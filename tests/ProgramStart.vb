@@ -1,4 +1,4 @@
-Imports System.Reflection
+﻿Imports System.Reflection
 Imports System.Xml
 
 ''' <summary>
@@ -97,7 +97,13 @@ Public Class ProgramStart
 
     Private Sub Start()
         Okna = New List(Of String)
-        GetType(Global.zentalio.Form1).GetField("Demo").SetValue(Nothing, False)    ' as in a new process
+        ' As in a new process: no demo flag, licence level 0, no sort left on the Shared tables
+        ' (their columns are made anew at each start, and a sort on the old ones breaks row changes).
+        GetType(Global.zentalio.Form1).GetField("Demo").SetValue(Nothing, False)
+        Global.zentalio.Form1.WersjaUprawenien = 0
+        For Each t In {Global.zentalio.Form1.DTdokumenty, Global.zentalio.Form1.DTpozycje, Global.zentalio.Form1.DTsVat}
+            t.DefaultView.Sort = ""
+        Next
         Dim bledy As New List(Of Exception)
         Dim obsluga As Threading.ThreadExceptionEventHandler = Sub(s, e) bledy.Add(e.Exception)
         AddHandler Application.ThreadException, obsluga
@@ -211,6 +217,7 @@ Public Class ProgramStart
 
     Private Sub Zamknij()
         If Form1 Is Nothing Then Return
+        CType(Pole("DGVdane"), DataGridView).DataSource = Nothing    ' a disposed grid left bound to the Shared table
         Form1.Close()    ' Form1_Close ends the ERP session; the program's own exits would End the process
         Form1.Dispose()
         Application.DoEvents()
