@@ -282,15 +282,6 @@ Public Class BibliotekaTests
         Return CType(f.Controls.Find(nazwa, True).Single(), T)
     End Function
 
-    Private Shared Function Wszystkie(Of T As Control)(f As Control) As IEnumerable(Of T)
-        Dim wynik As New List(Of T)
-        For Each c As Control In f.Controls
-            If TypeOf c Is T Then wynik.Add(CType(c, T))
-            wynik.AddRange(Wszystkie(Of T)(c))
-        Next
-        Return wynik
-    End Function
-
     ''' <summary>
     ''' What the program holds after its start, for the dialogs that read it through Form1:
     ''' Form1.Myconn connected to the database as operator 1, configuration record 2 (Form1.konf2)

@@ -18,7 +18,7 @@ Public Class DialogiTests
 #Region "J10 Configuration"
     <Fact>
     Public Sub Konfiguracja_KatalogIOpcjaZapisaneIWczytaneWNowymOknie()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim nowyFS = Path.Combine(p.Katalog, "FS2")
             Directory.CreateDirectory(nowyFS)
             Dim u As New Uzytkownik
@@ -62,7 +62,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub Konfiguracja_KatalogiSprawdzanePolaWlasneUnikatowe()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim stan As New List(Of String)
             Dim podpowiedz As String = Nothing
             Dim u As New Uzytkownik
@@ -101,7 +101,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub Konfiguracja_TworzyFlageIKategorie()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim numery As New List(Of Integer)
             Dim wybrane As String = Nothing
             Dim u As New Uzytkownik
@@ -138,7 +138,7 @@ Public Class DialogiTests
 #Region "J11 Customer EDI parameters"
     <Fact>
     Public Sub ParametryKontrahenta_F5ZapisujeGlnOdbiorcyWJegoPoluWlasnym()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             p.Kliknij("RB_FS_OUT")
             DodajDokument(p, "FS 1/2026")
             WejdzWWiersz(p, 0)
@@ -167,7 +167,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub ParametryKontrahenta_WersjaEdiWymagaPoziomuLicencji()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim k1 = Konf(p, "konf")
             k1.VInt7 = 4 : k1.VInt8 = 3        ' sync mode in kh_Pole5, product code field in kh_Pole4
             Dim k2 = Konf(p, "konf2")
@@ -216,7 +216,7 @@ Public Class DialogiTests
     <Fact>
     Public Sub PolaWlasne_PierwszyStartIMenuTworzaCechyIPolaRozszerzone()
         zentalio.Form1.WersjaUprawenien = 0     ' as in a new process: the first start reads it before the licence (an earlier test may have set it)
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim cecha = CInt(Wartosc(p.Baza, "SELECT ckh_Id FROM dbo.sl_CechaKh WHERE ckh_Nazwa='EDI Wyślij Numer WZ'"))
             Assert.Equal(cecha, Konf(p, "konf").VInt9)
             Assert.Equal(0, CInt(Wartosc(p.Baza, "SELECT COUNT(*) FROM dbo.pw_Pole")))
@@ -252,7 +252,7 @@ Public Class DialogiTests
 #Region "J13 Extra-data panel"
     <Fact>
     Public Sub DaneDodatkowe_NumerZamowieniaZapisanyWWierszu()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             p.Kliknij("RB_FS_OUT")
             DodajDokument(p, "FS 1/2026")
             WejdzWWiersz(p, 0)
@@ -285,7 +285,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub DaneDodatkowe_NumerWZZDatyIPowodKorektyZF2()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Konf(p, "konf").VInt10 = 3
             p.Kliknij("RB_KFS_OUT")
             DodajDokument(p, "KFS 1/2026")
@@ -329,7 +329,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub NumeryPozycjiZamowienia_UzytkownikPodajeLpZZamowienia()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Konf(p, "konf").VInt10 = 3
             ' The order ZK 1/2026 (id 1) as the import logged it: its lines 1 and 2, with other products than the invoice's.
             Dim log = CStr(p.Pole("LogZKFS").GetType().GetProperty("LogTableName").GetValue(p.Pole("LogZKFS")))
@@ -382,7 +382,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub WyborKontrahenta_GlnZapisanyNaWybranymTylkoZaZgodaNaNadpisanie()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             For Each nadpisz In {False, True}
                 Dim u As New Uzytkownik
                 u.Wybory("wybor_kh") = Sub(f)
@@ -410,7 +410,7 @@ Public Class DialogiTests
     ''' </summary>
     <Fact>
     Public Sub WyborTowaru_KodKupujacegoZapisanyWPoluWybranegoTowaru()
-        Using p = ProgramStart.Uruchom(), po As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim k1 = Konf(p, "konf")
             k1.VInt3 = 1 : k1.VInt1 = 2        ' buyer's code, in tw_Pole1
             Dim u As New Uzytkownik
@@ -440,26 +440,6 @@ Public Class DialogiTests
 #End Region
 
 #Region "The user"
-    ''' <summary>
-    ''' What outlives the window in the test process and a new process would not have: the grid's
-    ''' binding to the program's Shared document table (Form1.DTdokumenty) and the sort the grid
-    ''' gives its default view (the table's columns are made anew at each start, and a sort left on
-    ''' the old ones breaks every later change of a row), the licence level a test set.
-    ''' </summary>
-    Private Class Porzadek
-        Implements IDisposable
-        Private ReadOnly p As ProgramStart
-        Public Sub New(p As ProgramStart)
-            Me.p = p
-            zentalio.Form1.DTdokumenty.DefaultView.Sort = ""
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            If p.Form1 IsNot Nothing Then CType(p.Pole("DGVdane"), DataGridView).DataSource = Nothing
-            zentalio.Form1.DTdokumenty.DefaultView.Sort = ""
-            zentalio.Form1.WersjaUprawenien = 0
-        End Sub
-    End Class
-
     Private Shared ReadOnly PlikKatalogow As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RALSAZA", "ZENTALIO", "zentalio_DIR.xml")
 
     ''' <summary>
@@ -509,19 +489,6 @@ Public Class DialogiTests
             If Bledy.Count > 0 Then Throw New Exception("Answering a window failed; windows: " & String.Join(" | ", Okna), Bledy(0))
         End Sub
     End Class
-
-    Private Shared Function Przycisk(f As Form, tekst As String) As Button
-        Return Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = tekst)
-    End Function
-
-    Private Shared Function Wszystkie(Of T As Control)(c As Control) As List(Of T)
-        Dim wynik As New List(Of T)
-        For Each d As Control In c.Controls
-            If TypeOf d Is T Then wynik.Add(CType(d, T))
-            wynik.AddRange(Wszystkie(Of T)(d))
-        Next
-        Return wynik
-    End Function
 
     Private Shared Function Kontrolka(Of T As Control)(f As Form, nazwa As String) As T
         Return CType(f.Controls.Find(nazwa, True).Single(), T)

@@ -14,7 +14,7 @@ Public Class EksportFakturTests
 
     <Fact>
     Public Sub FakturaXml_PlikFlagaKategoriaLog()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Dim k2 = Konf(p, "konf2")
             k2.VInt6 = 1    ' export flag "Pilne" (number 1)
             k2.VInt7 = 1    ' export category "Sprzedaż"
@@ -72,7 +72,7 @@ Public Class EksportFakturTests
 
     <Fact>
     Public Sub FakturaEdifact_SegmentyIlosciSumy()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             WersjaEdiKontrahenta(p, 1, 5)
             Ustaw(p, "WersjaUprawenien", 320)   ' EDIFACT needs the licence level 320
             IloscDetalicznaTowaru(p, 1, "kg", 1D)
@@ -125,7 +125,7 @@ Public Class EksportFakturTests
     ''' </summary>
     <Fact>
     Public Sub WyborFormatuWgWersjiEdi_KCFirma_EdifactTylkoOd320()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             WersjaEdiKontrahenta(p, 3, 6)
             p.Kliknij("RB_FS_OUT")
             Dodaj(p, "FS 1/2026", "FS 2/2026")
@@ -166,7 +166,7 @@ Public Class EksportFakturTests
     Public Sub NazwaPliku_PodkatalogNowyMyslnik()
         Dim baza = NowaBaza("Z")
         Wartosc(baza, "UPDATE adr__Ewid SET adr_NIP='887-766-55-44' WHERE adr_Id=1")
-        Using p = ProgramStart.Uruchom(baza), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom(baza)
             Ustaw(p, "WersjaUprawenien", 338)
             Konf(p, "konf").VBool7 = True
             Dim kat = Path.Combine(p.Katalog, "FS", "SIEC-MARKET")
@@ -186,7 +186,7 @@ Public Class EksportFakturTests
 
     <Fact>
     Public Sub KorektaXml_PrzedPoRoznicaTabelaVat()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             Konf(p, "konf2").VInt6 = 1
             p.Kliknij("RB_KFS_OUT")
             Dodaj(p, "KFS 1/2026")
@@ -231,7 +231,7 @@ Public Class EksportFakturTests
 
     <Fact>
     Public Sub KorektaEdifact_IlosciWartosciPrzedPoRoznica()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             WersjaEdiKontrahenta(p, 1, 5)
             Ustaw(p, "WersjaUprawenien", 320)
             IloscDetalicznaTowaru(p, 1, "kg", 1D)
@@ -270,10 +270,10 @@ Public Class EksportFakturTests
     Public Sub OdbiorcaNaLiscieBezNumeruZamowienia()
         Dim baza = NowaBaza("Z")
         Wartosc(baza, "UPDATE adr__Ewid SET adr_NIP='111-222-33-44' WHERE adr_IdObiektu=2 AND adr_TypAdresu=1")
-        Using p = ProgramStart.Uruchom(baza), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom(baza)
             Konf(p, "konf").VStrL9 = "1112223344"
             For Each tryb In {"RB_FS_OUT|FS 1/2026", "RB_KFS_OUT|KFS 1/2026"}
-                Using o As New Odpowiadacz(Function(f) Odpowiedz(f, Nothing))    ' "change the mode?" Yes
+                Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, Nothing))    ' "change the mode?" Yes
                     p.Kliknij(tryb.Split("|"c)(0))
                 End Using
                 Dodaj(p, tryb.Split("|"c)(1))
@@ -289,10 +289,10 @@ Public Class EksportFakturTests
     ''' </summary>
     <Fact>
     Public Sub DemoNajwyzejDwaDokumenty()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             For Each tryb In {"RB_FS_OUT|FS 1/2026|FS 2/2026|FS 1/2026", "RB_KFS_OUT|KFS 1/2026|KFS 1/2026|KFS 1/2026"}
                 Dim t = tryb.Split("|"c)
-                Using o As New Odpowiadacz(Function(f) Odpowiedz(f, Nothing))
+                Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, Nothing))
                     p.Kliknij(t(0))
                 End Using
                 For Each numer In t.Skip(1)
@@ -310,7 +310,7 @@ Public Class EksportFakturTests
     ''' <summary>F3 opens the row's document, F4 the payer's card, F5 the recipient's card.</summary>
     <Fact>
     Public Sub KlawiszeF3F4F5()
-        Using p = ProgramStart.Uruchom(), g As New Porzadek(p)
+        Using p = ProgramStart.Uruchom()
             p.Kliknij("RB_FS_OUT")
             Dodaj(p, "FS 1/2026")
             Zaznacz(p, 0)
@@ -352,30 +352,6 @@ Public Class EksportFakturTests
     End Sub
 
     ' ---------------------------------------------------------------- helpers
-
-    ''' <summary>
-    ''' Puts back what outlives the window in the test process and a new process would not have:
-    ''' the licence level a test set (Form1.WersjaUprawenien is Shared); the grid's binding to the
-    ''' program's shared document table and the sort the grid gave its default view
-    ''' (Form1.DTdokumenty is Shared, its columns made anew at each start: a sort left on old
-    ''' columns breaks every later change of a row, and a disposed grid left bound keeps later
-    ''' grids from dropping the rows the program deletes).
-    ''' </summary>
-    Private Class Porzadek
-        Implements IDisposable
-        Private ReadOnly p As ProgramStart
-        Private ReadOnly Poziom As Object
-        Public Sub New(p As ProgramStart)
-            Me.p = p
-            Poziom = p.Pole("WersjaUprawenien")
-            zentalio.Form1.DTdokumenty.DefaultView.Sort = ""
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            CType(p.Pole("DGVdane"), DataGridView).DataSource = Nothing
-            zentalio.Form1.DTdokumenty.DefaultView.Sort = ""
-            Ustaw(p, "WersjaUprawenien", Poziom)
-        End Sub
-    End Class
 
     ''' <summary>A click on a row of the grid: its cell becomes the current one, the row the selected one.</summary>
     Private Shared Sub Zaznacz(p As ProgramStart, wiersz As Integer)
@@ -467,7 +443,7 @@ Public Class EksportFakturTests
 
     ''' <summary>bt_dodaj: in the document picker the user shows every period, ticks the documents of these numbers and presses OK; any other window is answered Yes/OK.</summary>
     Private Shared Function Dodaj(p As ProgramStart, ParamArray numery() As String) As List(Of String)
-        Using o As New Odpowiadacz(Function(f) Odpowiedz(f, numery))
+        Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, numery))
             p.Kliknij("bt_dodaj")
             Return o.Okna
         End Using
@@ -475,37 +451,10 @@ Public Class EksportFakturTests
 
     ''' <summary>bt_generuj; every window answered Yes/OK. Returns the texts of the windows.</summary>
     Private Shared Function Generuj(p As ProgramStart) As List(Of String)
-        Using o As New Odpowiadacz(Function(f) Odpowiedz(f, Nothing))
+        Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, Nothing))
             p.Kliknij("bt_generuj")
             Return o.Okna
         End Using
     End Function
 
-    Private Shared Function Odpowiedz(f As Form, numery() As String) As Boolean
-        If Not ProgramStart.Gotowe(f) Then Return False
-        If f.GetType().Name = "GT_ListaWyboru" Then
-            Wszystkie(Of ComboBox)(f).Single().SelectedIndex = 0     ' Nieokreślony: every date
-            Dim dgv = Wszystkie(Of DataGridView)(f).Single()
-            Dim klik = GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance)
-            For i As Integer = 0 To dgv.Rows.Count - 1
-                If numery.Contains(CStr(CType(dgv.Rows(i).DataBoundItem, DataRowView)("dok_NrPelny"))) Then klik.Invoke(dgv, {New DataGridViewCellEventArgs(0, i)})
-            Next
-            ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Text = "&OK"))
-            Return True
-        End If
-        Dim przycisk = Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
-        If przycisk Is Nothing Then przycisk = Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
-        If przycisk Is Nothing Then Return False
-        ProgramStart.Kliknij(przycisk)
-        Return True
-    End Function
-
-    Private Shared Function Wszystkie(Of T As Control)(f As Control) As IEnumerable(Of T)
-        Dim wynik As New List(Of T)
-        For Each c As Control In f.Controls
-            If TypeOf c Is T Then wynik.Add(CType(c, T))
-            wynik.AddRange(Wszystkie(Of T)(c))
-        Next
-        Return wynik
-    End Function
 End Class

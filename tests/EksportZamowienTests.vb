@@ -210,7 +210,7 @@ Public Class EksportZamowienTests
                 ' Configuration, "Utwórz pola automatyczne": the customer field "Wersja EDI dla kontrahenta".
                 Using New Odpowiadacz(Function(f)
                                           If Not ProgramStart.Gotowe(f) Then Return False
-                                          If f.GetType().Name <> "fm_ZalozPolaWlasne" Then Return Odpowiedz(f, Nothing)
+                                          If f.GetType().Name <> "fm_ZalozPolaWlasne" Then Return OdpowiedzNaLiscie(f, Nothing)
                                           ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Name = "bt_utworz"))
                                           Return True
                                       End Function)
@@ -261,7 +261,7 @@ Public Class EksportZamowienTests
             Dim mapowanie As New List(Of String)
             Using o As New Odpowiadacz(Function(f)
                                            If Not ProgramStart.Gotowe(f) Then Return False
-                                           If f.GetType().Name <> "fm_DokLpZam" Then Return Odpowiedz(f, Nothing)
+                                           If f.GetType().Name <> "fm_DokLpZam" Then Return OdpowiedzNaLiscie(f, Nothing)
                                            Dim dok = CType(f.GetType().GetField("DtDokGT").GetValue(f), DataTable)
                                            For Each r As DataRow In dok.Rows
                                                mapowanie.Add(r("glg_Info").ToString)
@@ -405,7 +405,7 @@ Public Class EksportZamowienTests
             End If
         End Using
         Try
-            Using o As New Odpowiadacz(Function(f) Odpowiedz(f, numery))
+            Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, numery))
                 p.Kliknij("bt_dodaj")
                 Return o.Okna
             End Using
@@ -423,37 +423,10 @@ Public Class EksportZamowienTests
 
     ''' <summary>bt_generuj; every window answered Yes, else OK. Returns the texts of the windows.</summary>
     Private Shared Function Generuj(p As ProgramStart) As List(Of String)
-        Using o As New Odpowiadacz(Function(f) Odpowiedz(f, Nothing))
+        Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, Nothing))
             p.Kliknij("bt_generuj")
             Return o.Okna
         End Using
     End Function
 
-    Private Shared Function Odpowiedz(f As Form, numery() As String) As Boolean
-        If Not ProgramStart.Gotowe(f) Then Return False
-        If f.GetType().Name = "GT_ListaWyboru" Then
-            Wszystkie(Of ComboBox)(f).Single().SelectedIndex = 0     ' "Nieokreślony": any date
-            Dim dgv = Wszystkie(Of DataGridView)(f).Single()
-            Dim klik = GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance)
-            For i As Integer = 0 To dgv.Rows.Count - 1
-                If numery.Contains(CStr(CType(dgv.Rows(i).DataBoundItem, DataRowView)("dok_NrPelny"))) Then klik.Invoke(dgv, {New DataGridViewCellEventArgs(0, i)})
-            Next
-            ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Text = "&OK"))
-            Return True
-        End If
-        Dim przycisk = Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
-        If przycisk Is Nothing Then przycisk = Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
-        If przycisk Is Nothing Then Return False
-        ProgramStart.Kliknij(przycisk)
-        Return True
-    End Function
-
-    Private Shared Function Wszystkie(Of T As Control)(f As Control) As IEnumerable(Of T)
-        Dim wynik As New List(Of T)
-        For Each c As Control In f.Controls
-            If TypeOf c Is T Then wynik.Add(CType(c, T))
-            wynik.AddRange(Wszystkie(Of T)(c))
-        Next
-        Return wynik
-    End Function
 End Class

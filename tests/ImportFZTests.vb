@@ -68,18 +68,6 @@ Public Class ImportFZTests
 #End Region
 
 #Region "The user"
-    ''' <summary>Sets the Polish culture on the test's thread (the program's and its windows' thread).</summary>
-    Private Class KulturaPolska
-        Implements IDisposable
-        Private ReadOnly Poprzednia As CultureInfo = Thread.CurrentThread.CurrentCulture
-        Public Sub New()
-            Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo("pl-PL")
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Thread.CurrentThread.CurrentCulture = Poprzednia
-        End Sub
-    End Class
-
     ''' <summary>
     ''' The licence level the KFZ import needs (Form1.6.vb:25), set by the test's own call for the
     ''' time it lives; the program itself stays the unlicensed demo.
@@ -96,58 +84,9 @@ Public Class ImportFZTests
         End Sub
     End Class
 
-    ''' <summary>
-    ''' Answers the windows as the user does: in the open-file dialog types the file name(s) and
-    ''' presses Open; a window whose text holds one of Nie gets No (Nie), any other Yes (Tak), else OK; a
-    ''' window of a type in Wybory is handed to it. Okna: the texts of the windows answered.
-    ''' </summary>
-    Private Class Uzytkownik
-        Public Plik As String = ""
-        Public Nie As New List(Of String)
-        Public Wybory As New Dictionary(Of String, Func(Of Form, Boolean))
-        Public Okna As New List(Of String)
-        Public Bledy As New List(Of Exception)
-
-        Public Function Odpowiedz(f As Form) As Boolean
-            If Not ProgramStart.Gotowe(f) Then Return False
-            Dim tekst = TekstOkna(f)
-            Try
-                If Wybory.ContainsKey(f.GetType().Name) Then
-                    If Not Wybory(f.GetType().Name)(f) Then Return False
-                ElseIf f.GetType().Name = "DialogForm" Then
-                    Wszystkie(Of ComboBox)(f).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox)).Text = Plik
-                    ProgramStart.Kliknij(Przycisk(f, "Open"))
-                Else
-                    Dim n = Nie.Any(Function(t) tekst.Contains(t))
-                    Dim b = If(Przycisk(f, If(n, "No", "Yes")), Przycisk(f, If(n, "Nie", "Tak")))      ' MsgBox, FlexibleMessageBox
-                    If b Is Nothing Then b = Przycisk(f, "OK")
-                    ProgramStart.Kliknij(b)
-                End If
-            Catch ex As Exception
-                Bledy.Add(ex)
-                f.BeginInvoke(New Action(AddressOf f.Close))    ' the test fails, not hangs
-            End Try
-            Okna.Add(tekst)
-            Return True
-        End Function
-    End Class
-
-    Private Shared Function Wszystkie(Of T As Control)(f As Control) As List(Of T)
-        Dim wynik As New List(Of T)
-        For Each c As Control In f.Controls
-            If TypeOf c Is T Then wynik.Add(CType(c, T))
-            wynik.AddRange(Wszystkie(Of T)(c))
-        Next
-        Return wynik
-    End Function
-
-    Private Shared Function Przycisk(f As Form, tekst As String) As Button
-        Return Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = tekst)
-    End Function
-
     ''' <summary>The user's click on a Form1 control, with the windows it opens answered by u.</summary>
-    Private Shared Function Kliknij(p As ProgramStart, nazwa As String, Optional u As Uzytkownik = Nothing) As Uzytkownik
-        u = If(u, New Uzytkownik)
+    Private Shared Function Kliknij(p As ProgramStart, nazwa As String, Optional u As UzytkownikImportu = Nothing) As UzytkownikImportu
+        u = If(u, New UzytkownikImportu)
         Using New Odpowiadacz(AddressOf u.Odpowiedz)
             p.Kliknij(nazwa)
         End Using
@@ -156,8 +95,8 @@ Public Class ImportFZTests
     End Function
 
     ''' <summary>"Dodaj" in the FZ/KFZ mode: the open-file dialog starts in the FZ folder, the user picks the file(s).</summary>
-    Private Shared Function Dodaj(p As ProgramStart, plik As String, Optional u As Uzytkownik = Nothing) As Uzytkownik
-        u = If(u, New Uzytkownik)
+    Private Shared Function Dodaj(p As ProgramStart, plik As String, Optional u As UzytkownikImportu = Nothing) As UzytkownikImportu
+        u = If(u, New UzytkownikImportu)
         u.Plik = plik
         Return Kliknij(p, "bt_dodaj", u)
     End Function
@@ -273,7 +212,7 @@ Public Class ImportFZTests
             Assert.Equal("ALFA", Dokumenty(p).Rows.Cast(Of DataRow).Single()("do_fikod"))
             ' A GLN nobody has: the supplier picker opens (the NIP is not tried); cancelled, nothing is added.
             Zapisz(p, "gln.xml", FakturaXml("FV/0401/2026", EanKawa, "1", "30.00", "30.00", "6.90", "36.90", gln:="5900000000999"))
-            Dim u As New Uzytkownik
+            Dim u As New UzytkownikImportu
             u.Wybory("wybor_kh") = Function(f)
                                        ProgramStart.Kliknij(Przycisk(f, "Anuluj"))
                                        Return True
@@ -291,7 +230,7 @@ Public Class ImportFZTests
             p.Kliknij("RB_FZ_IN")
             ' FV/0042/2026 from ALFA is already in the ERP this year (sample FZ 1/2026): the user refuses.
             Zapisz(p, "stara.xml", FakturaXml("FV/0042/2026", EanKawa, "1", "30.00", "30.00", "6.90", "36.90"))
-            Dim u As New Uzytkownik
+            Dim u As New UzytkownikImportu
             u.Nie.Add("Istnieje już w danych Subiekta")
             Dodaj(p, "stara.xml", u)
             Assert.Contains("FZ 1/2026", u.Okna(1))
@@ -299,14 +238,14 @@ Public Class ImportFZTests
             ' The same invoice twice in the list (spr_powt): the user refuses.
             Zapisz(p, "nowa.xml", FakturaXml("FV/0500/2026", EanKawa, "1", "30.00", "30.00", "6.90", "36.90"))
             Dodaj(p, "nowa.xml")
-            u = New Uzytkownik
+            u = New UzytkownikImportu
             u.Nie.Add("jest już dodany")
             Dodaj(p, "nowa.xml", u)
             Assert.Contains("Dokument o numerze: FV/0500/2026 jest już dodany", u.Okna(1))
             Assert.Single(Dokumenty(p).Rows)
             ' The batch button (the list is dropped: "change mode?" Yes) skips the booked invoice
             ' without asking and imports the new one.
-            u = New Uzytkownik
+            u = New UzytkownikImportu
             u.Wybory("LogResult") = Function(f)
                                         Dim zamknij = Przycisk(f, "Zamknij")
                                         If Not zamknij.Visible Then Return False
@@ -347,7 +286,7 @@ Public Class ImportFZTests
             Assert.Empty(Dokumenty(p).Rows)
             Using poziom As New PoziomLicencji(320)
                 ' An unknown product, the picker cancelled: the correction is listed without lines.
-                u = New Uzytkownik
+                u = New UzytkownikImportu
                 u.Wybory("wybor_tw") = Function(f)
                                            ProgramStart.Kliknij(Przycisk(f, "Anuluj"))
                                            Return True
@@ -355,7 +294,7 @@ Public Class ImportFZTests
                 Dodaj(p, "kor.xml", u)
                 Assert.Single(Dokumenty(p).Rows)
                 ' It cannot be saved: the user is told and asked about the file, answers No.
-                u = New Uzytkownik
+                u = New UzytkownikImportu
                 u.Nie.Add("Wystąpił błąd w przesyłaniu dokumentów")
                 Kliknij(p, "bt_generuj", u)
                 Assert.Contains(u.Okna, Function(t) t.Contains("Bład próbnego zapisu dokumentu"))

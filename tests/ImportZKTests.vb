@@ -52,63 +52,6 @@ Public Class ImportZKTests
 #End Region
 
 #Region "The user"
-    ''' <summary>Sets the Polish culture on the test's thread (the program's and its windows' thread).</summary>
-    Private Class KulturaPolska
-        Implements IDisposable
-        Private ReadOnly Poprzednia As CultureInfo = Thread.CurrentThread.CurrentCulture
-        Public Sub New()
-            Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo("pl-PL")
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Thread.CurrentThread.CurrentCulture = Poprzednia
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' Answers the windows as the user does: in the open-file dialog types the file name and
-    ''' presses Open; a question whose text holds one of Nie gets No, any other Yes; a message OK.
-    ''' Windows of a given type (a picker) go to Wybory. Okna: the texts of the windows answered.
-    ''' </summary>
-    Private Class Uzytkownik
-        Public Plik As String = ""
-        Public Nie As New List(Of String)
-        Public Wybory As New Dictionary(Of String, Func(Of Form, Boolean))
-        Public Okna As New List(Of String)
-        Public Bledy As New List(Of Exception)
-
-        Public Function Odpowiedz(f As Form) As Boolean
-            If Not ProgramStart.Gotowe(f) Then Return False
-            Dim tekst = TekstOkna(f)
-            Try
-                If Wybory.ContainsKey(f.GetType().Name) Then
-                    If Not Wybory(f.GetType().Name)(f) Then Return False
-                ElseIf f.GetType().Name = "DialogForm" Then
-                    Dim nazwa = Wszystkie(Of ComboBox)(f).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox))
-                    nazwa.Text = Plik
-                    ProgramStart.Kliknij(Przycisk(f, "Open"))
-                Else
-                    ' A question: Yes or No (Tak/Nie in the program's own box); a message: OK; a picker not expected: Anuluj.
-                    Dim odpowiedzi = If(Nie.Any(Function(t) tekst.Contains(t)), {"No", "Nie"}, {"Yes", "Tak"})
-                    Dim b = odpowiedzi.Concat({"Anuluj", "OK"}).Select(Function(t) Przycisk(f, t)).FirstOrDefault(Function(x) x IsNot Nothing)
-                    If b IsNot Nothing Then ProgramStart.Kliknij(b) Else f.BeginInvoke(New Action(AddressOf f.Close))
-                End If
-            Catch ex As Exception
-                Bledy.Add(ex)
-            End Try
-            Okna.Add(tekst)
-            Return True
-        End Function
-    End Class
-
-    Private Shared Function Wszystkie(Of T As Control)(f As Control) As List(Of T)
-        Dim wynik As New List(Of T)
-        For Each c As Control In f.Controls
-            If TypeOf c Is T Then wynik.Add(CType(c, T))
-            wynik.AddRange(Wszystkie(Of T)(c))
-        Next
-        Return wynik
-    End Function
-
     ''' <summary>Presses a key on the control as the user does: its KeyDown handlers run.</summary>
     Private Shared Sub Klawisz(c As Control, k As Keys)
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {New KeyEventArgs(k)})
@@ -126,12 +69,8 @@ Public Class ImportZKTests
                End Function
     End Function
 
-    Private Shared Function Przycisk(f As Form, tekst As String) As Button
-        Return Wszystkie(Of Button)(f).FirstOrDefault(Function(b) b.Text.Replace("&", "") = tekst)
-    End Function
-
     ''' <summary>The user's click on a Form1 button, with the windows it opens answered by u.</summary>
-    Private Shared Sub Kliknij(p As ProgramStart, przycisk As String, u As Uzytkownik)
+    Private Shared Sub Kliknij(p As ProgramStart, przycisk As String, u As UzytkownikImportu)
         Using New Odpowiadacz(AddressOf u.Odpowiedz)
             p.Kliknij(przycisk)
         End Using
@@ -139,8 +78,8 @@ Public Class ImportZKTests
     End Sub
 
     ''' <summary>"Dodaj" in the orders mode: the open-file dialog starts in the orders folder, the user picks the file.</summary>
-    Private Shared Function Dodaj(p As ProgramStart, plik As String, Optional u As Uzytkownik = Nothing) As Uzytkownik
-        u = If(u, New Uzytkownik)
+    Private Shared Function Dodaj(p As ProgramStart, plik As String, Optional u As UzytkownikImportu = Nothing) As UzytkownikImportu
+        u = If(u, New UzytkownikImportu)
         u.Plik = plik
         Kliknij(p, "bt_dodaj", u)
         Return u
@@ -183,7 +122,7 @@ Public Class ImportZKTests
             Assert.Equal(40.5D, CDec(poz("ob_CNetto")))
             Assert.Equal(1, CType(p.Pole("DGVdane"), DataGridView).Rows.Count)
 
-            u = New Uzytkownik
+            u = New UzytkownikImportu
             Kliknij(p, "bt_generuj", u)
             Assert.Contains(u.Okna, Function(t) t.Contains("Wersja Demo programu"))
             Assert.Equal(1, CInt(ZK(p, "ZAM/1/2026", "D.dok_PlatnikId")))
@@ -216,7 +155,7 @@ Public Class ImportZKTests
             Assert.Equal(GlnSklep, dok("do_GLNDP"))
             Assert.Equal("HERB-100", Pozycje(p).Rows.Cast(Of DataRow).Single()("ob_twkod"))
 
-            Kliknij(p, "bt_generuj", New Uzytkownik)
+            Kliknij(p, "bt_generuj", New UzytkownikImportu)
             Assert.Equal(1, CInt(ZK(p, "ZAM/E/7", "D.dok_PlatnikId")))
             Assert.Equal(#3/2/2026#, CDate(ZK(p, "ZAM/E/7", "D.dok_DataWyst")))
             Assert.Equal(#3/6/2026#, CDate(ZK(p, "ZAM/E/7", "D.dok_TerminRealizacji")))
@@ -246,7 +185,7 @@ Public Class ImportZKTests
             Assert.Empty(u.Okna.Skip(1))
             Assert.Equal({"ZAM/2/2026", "ZAM/E/8"}, Dokumenty(p).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("do_NrOryg"))))
 
-            u = New Uzytkownik
+            u = New UzytkownikImportu
             Kliknij(p, "bt_generuj", u)
             Assert.Single(u.Okna)           ' the demo notice only
             Assert.Equal(1, CInt(ZK(p, "ZAM/2/2026", "P.ob_TowId")))
@@ -263,7 +202,7 @@ Public Class ImportZKTests
         Using pl As New KulturaPolska(), p = ProgramStart.Uruchom()
             Const GlnNowy = "5901234000099"
             File.WriteAllText(Path.Combine(p.Katalog, "ZK", "nowy.xml"), ZamowienieXml("ZAM/N/1", "2026-03-02", GlnNowy, "5901111009999", "5", "3.40"))
-            Dim u As New Uzytkownik
+            Dim u As New UzytkownikImportu
             ' The customer search: "market", the second found (the shop), chosen; the product search: "cukier".
             u.Wybory("wybor_kh") = Wybierz("tx_GTnazwa", "market", Keys.Down)
             u.Wybory("wybor_tw") = Wybierz("tx_GTNazwa", "cukier")
@@ -292,7 +231,7 @@ Public Class ImportZKTests
             ' The buyer has no GLN, only its NIP (RFF+VA): customer 3 DELTA, NIP 951-203-45-67.
             Dim edi = ZamowienieEdifact("ZAM/E/9", 15).Replace("NAD+BY+" & GlnSiec & "::9'", "NAD+BY+::9++Hurtownia Delta'RFF+VA:9512034567'")
             File.WriteAllText(Path.Combine(p.Katalog, "ZK", "orders.edi"), edi)
-            Dim u As New Uzytkownik
+            Dim u As New UzytkownikImportu
             u.Wybory("wybor_kh") = Function(f)
                                        ProgramStart.Kliknij(Przycisk(f, "Anuluj"))
                                        Return True
@@ -311,14 +250,14 @@ Public Class ImportZKTests
             File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zam1.xml"), ZamowienieXml("ZAM/1/2026", "2026-03-02", GlnSiec, EanKawa, "3", "40.50"))
             Dodaj(p, "zam1.xml")
             ' The same number again in the grid (spr_powt): the user refuses.
-            Dim u As New Uzytkownik
+            Dim u As New UzytkownikImportu
             u.Nie.Add("jest już dodany")
             Dodaj(p, "zam1.xml", u)
             Assert.Contains("Dokument o numerze: ZAM/1/2026 jest już dodany", u.Okna(1))
             Assert.Single(Dokumenty(p).Rows)
             ' A number the ERP already has as this customer's order this year (sample ZK 1/2026): the user refuses.
             File.WriteAllText(Path.Combine(p.Katalog, "ZK", "stare.xml"), ZamowienieXml("ZAM/0017/2026", "2026-03-02", GlnSiec, EanKawa, "1", "40.50"))
-            u = New Uzytkownik
+            u = New UzytkownikImportu
             u.Nie.Add("Istnieje już w danych Subiekta")
             Dodaj(p, "stare.xml", u)
             Assert.Contains("ZK 1/2026", u.Okna(1))
@@ -352,7 +291,7 @@ Public Class ImportZKTests
             Konf(p, "konf3").VInt1 = 1      ' processed files: delete
             File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zamA.xml"), ZamowienieXml("ZAM/A", "2026-03-02", GlnSiec, EanKawa, "1", "40.50"))
             File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zamB.xml"), ZamowienieXml("ZAM/B", "2026-03-03", GlnSiec, EanHerbata, "6", "11.25"))
-            Dim u As New Uzytkownik
+            Dim u As New UzytkownikImportu
             ' The log window: closed by the user once its close button shows (the run has ended).
             u.Wybory("LogResult") = Function(f)
                                         Dim zamknij = Przycisk(f, "Zamknij")
