@@ -1,5 +1,4 @@
 Imports System.Globalization
-Imports System.Threading
 Imports fenrerex.Wspolne_RALSAZA
 
 ''' <summary>

@@ -1,6 +1,4 @@
-Imports System.Globalization
 Imports System.Reflection
-Imports System.Threading
 Imports fenrerex.Wspolne_RALSAZA
 Imports ICSharpCode.SharpZipLib.Zip
 
