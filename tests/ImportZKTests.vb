@@ -194,6 +194,23 @@ Public Class ImportZKTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DrugieZamowienieWyslanePoPierwszymMaTylkoSwojePozycje()
+        Using pl As New KulturaPolska(), p = ProgramStart.Uruchom()
+            Konf(p, "konf3").VInt1 = 1      ' processed files: delete
+            File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zam1.xml"), ZamowienieXml("ZAM/1/2026", "2026-03-02", GlnSiec, EanKawa, "2", "40.50"))
+            Dodaj(p, "zam1.xml")
+            Kliknij(p, "bt_generuj", New UzytkownikImportu)
+            ' Without clicking the mode again: the next order gets the first order's do_id again.
+            File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zam2.xml"), ZamowienieXml("ZAM/2/2026", "2026-03-03", GlnSiec, EanHerbata, "7", "11.25"))
+            Dodaj(p, "zam2.xml")
+            Kliknij(p, "bt_generuj", New UzytkownikImportu)
+            Assert.Equal(2, CInt(ZK(p, "ZAM/2/2026", "P.ob_TowId")))
+            Assert.Equal(7D, CDec(ZK(p, "ZAM/2/2026", "P.ob_Ilosc")))
+            Assert.Empty(Pozycje(p).Rows)
+        End Using
+    End Sub
+
 #Region "The rules the job rests on"
     <Fact>
     Public Sub KlientIProduktBezDopasowaniaWybieraUzytkownikAGlnZostajeZapisany()

@@ -393,6 +393,7 @@ Partial Public Class Form1
                     Exit For
                 End If
             Next
+            For Each r As DataRow In DTpozycje.Select("ob_doid = " & i) : DTpozycje.Rows.Remove(r) : Next
         Next
         ' The list is cleared even when the user declined, so those files are not offered again.
         LSkasujPlikiXML.Clear()
