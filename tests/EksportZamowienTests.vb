@@ -331,6 +331,49 @@ Public Class EksportZamowienTests
     End Sub
 
     <Fact>
+    Public Sub LiniaBezJednostkiNieDostajeLiniiZamowieniaInnegoTowaru()
+        Using pl As New KulturaPolska(), p = ProgramStart.Uruchom()
+            ' Order NK/77/2026 of SIEC-MARKET: line 1 sugar without a unit, line 2 coffee in PCE.
+            Dim linia = Function(lp As Integer, ean As String, ilosc As String, jm As String) "<Line><Line-Item><LineNumber>" & lp &
+                "</LineNumber><EAN>" & ean & "</EAN><OrderedQuantity>" & ilosc & "</OrderedQuantity><OrderedUnitNetPrice>9.99</OrderedUnitNetPrice>" & jm & "</Line-Item></Line>"
+            File.WriteAllText(Path.Combine(p.Katalog, "ZK", "nk77.xml"), "<?xml version=""1.0"" encoding=""UTF-8""?><Document-Order><Order-Header>" &
+                "<OrderNumber>NK/77/2026</OrderNumber><OrderDate>2026-03-02</OrderDate><ExpectedDeliveryDate>2026-03-05</ExpectedDeliveryDate>" &
+                "<OrderCurrency>PLN</OrderCurrency><DocumentFunctionCode>O</DocumentFunctionCode></Order-Header><Order-Parties><Buyer><ILN>5901234000017</ILN></Buyer>" &
+                "<DeliveryPoint><ILN>5901234000024</ILN></DeliveryPoint><Seller><ILN>" & NaszGLN & "</ILN></Seller></Order-Parties><Order-Lines>" &
+                linia(1, "5901111001038", "7", "") & linia(2, "5901111001014", "1", "<UnitOfMeasure>PCE</UnitOfMeasure>") &
+                "</Order-Lines><Order-Summary><TotalLines>2</TotalLines></Order-Summary></Document-Order>")
+            Using New Odpowiadacz(AddressOf New UzytkownikImportu With {.Plik = "nk77.xml"}.Odpowiedz)
+                p.Kliknij("bt_dodaj")
+                p.Kliknij("bt_generuj")
+            End Using
+            Konf(p, "konf").VInt10 = 3       ' EDIXML for Sollemex
+            p.Kliknij("RB_ZK_POTW_OUT")
+            Dodaj(p, "ZK 3/2026")
+            ' The sugar line has no usable order line of its own: the user is asked and gives it line 1.
+            Dim zapytano As New List(Of String)
+            Using New Odpowiadacz(Function(f)
+                                      If Not ProgramStart.Gotowe(f) Then Return False
+                                      If f.GetType().Name <> "fm_DokLpZam" Then Return OdpowiedzNaLiscie(f, Nothing)
+                                      For Each r As DataRow In CType(f.GetType().GetField("DtDokGT").GetValue(f), DataTable).Rows
+                                          zapytano.Add(r("glg_Info").ToString)
+                                          r("glg_KhId") = 1
+                                      Next
+                                      ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Name = "bt_ok"))
+                                      Return True
+                                  End Function)
+                p.Kliknij("bt_generuj")
+            End Using
+            Assert.Equal({"Cukier biały 1 kg"}, zapytano.ToArray())
+            Dim x As New XmlDocument
+            x.Load(Assert.Single(Directory.GetFiles(Path.Combine(p.Katalog, "ZKPotw"))))
+            Dim pozycja = x.SelectSingleNode("//OrderResponse-Lines/Line/Line-Item")
+            Assert.Equal("5901111001038", pozycja("EAN").InnerText)
+            Assert.Equal("00001", pozycja("OrderLineNumber").InnerText)
+            Assert.Equal("7.000", pozycja("OrderedQuantity").InnerText)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub JednostkiMiaryWgWersjiEdi()
         Using fm As New Global.zentalio.Form1
             Dim jm = GetType(Global.zentalio.Form1).GetMethod("sgt2ecod_jm", BindingFlags.Instance Or BindingFlags.NonPublic)

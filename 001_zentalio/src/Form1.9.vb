@@ -287,6 +287,7 @@ Partial Public Class Form1
                                     Dim ZK_NrLp As Integer = pozdok("glg_iParam3")
                                     Dim nrpozStr As String = pozdok("glg_sParam2")
                                     For Each poz_zk As DataRow In DokTowZK.Rows
+                                        Find_OK = 0
                                         If ZK_NrLp = poz_zk("glg_iParam3") AndAlso ZK_Kht_ID = poz_zk("glg_iParam1") AndAlso ZK_GTId1 = poz_zk("glg_iParam2") AndAlso nrpozStr = poz_zk("glg_sParam2") Then
                                             Find_OK = 5
                                         ElseIf ZK_Kht_ID = poz_zk("glg_iParam1") Then
