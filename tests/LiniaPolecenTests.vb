@@ -208,6 +208,20 @@ Public Class LiniaPolecenTests
     End Sub
 
     <Fact>
+    Public Sub PrzyciskAwizaZWZWysylaAwizoZZamowieniemTejWZ()
+        Using p = ProgramStart.Uruchom()
+            Dim wyjscie As String = ""
+            Dim okna = NacisnijPrzycisk(p, wyjscie, "ClassWZEDI", "Wyslij_Awizo_Wysylki_do_EDI", 4)
+
+            ' The demo's notice, then the log; the run ends without the main window.
+            Assert.True(okna.SequenceEqual({"ECOD GT", TytulLogu}), String.Join(" | ", okna) & vbLf & wyjscie)
+            Dim x As New XmlDocument
+            x.Load(Assert.Single(Directory.GetFiles(Path.Combine(p.Katalog, "AW"), "AW 2026-01-15_WZ_1_2026.xml")))
+            Assert.Equal("ZAM/0017/2026", x.SelectSingleNode("//DespatchAdvice-Header/BuyerOrderNumber").InnerText)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FakturaBezZamowieniaZostawiaOtwartyProgramDoRecznejWysylki()
         Using p = ProgramStart.Uruchom()
             ' FS 2/2026 (id 5) loses its order ZK 2/2026: its order number is missing.

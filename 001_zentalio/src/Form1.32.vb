@@ -449,7 +449,11 @@ Partial Public Class Form1
                     RB_AW_Wysylka.Checked = True
                     RB_AW_WYS_CheckedChanged(RB_AW_Wysylka, Nothing)
 
-                    DodajFSWZ_DT(False, True, lNVDokId)
+                    ' The plug-in sends WZ ids (dok_Typ 11) and invoice ids under the same switch.
+                    Dim DTwz As New DataTable
+                    Dim lWZ = lNVDokId.FindAll(Function(id) Wspolne_RALSAZA.sql_Select(Myconn.SqlConn, True, DTwz, "SELECT dok_Id FROM dbo.dok__Dokument WHERE dok_Typ=11 AND dok_Id=@Id", SqlParams:={New SqlClient.SqlParameter("@Id", id)}) AndAlso DTwz.Rows.Count > 0)
+                    If lWZ.Count > 0 Then DodajFSWZ_DT(True, True, lWZ)
+                    If lWZ.Count < lNVDokId.Count Then DodajFSWZ_DT(False, True, lNVDokId.Except(lWZ).ToList())
 
                     InfoLogWczytano(fmLogRes, lNVDokId)
 
