@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Reflection
 
 Public Class NorvoRoTests
@@ -55,20 +54,46 @@ Public Class NorvoRoTests
         If oczekiwane.Contains("TzNV") Then Assert.Null(Uruchom(wyjscie, klasa, metoda, "--db", baza))
     End Sub
 
+    ''' <summary>
+    ''' Dane → Konfiguracja, tab 3, as the user sees it: the attribute for the automatic send
+    ''' (lk_NaviKhCh) "enabled:text". With wybor the user chooses that attribute in its menu and
+    ''' saves, else cancels.
+    ''' </summary>
+    Private Shared Function CechaWKonfiguracji(p As ProgramStart, Optional wybor As String = Nothing) As String
+        Dim stan As String = Nothing
+        Using New Odpowiadacz(Function(f)
+                                  If Not ProgramStart.Gotowe(f) Then Return False
+                                  If f.GetType().Name <> "fm_konfiguracja" Then Return OdpowiedzNaLiscie(f, Nothing)
+                                  Dim lk = CType(f.Controls.Find("lk_NaviKhCh", True).Single(), LinkLabel)
+                                  stan = lk.Enabled & ":" & lk.Text
+                                  If wybor IsNot Nothing Then
+                                      GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lk, {New LinkLabelLinkClickedEventArgs(lk.Links(0))})
+                                      Dim cmb = f.GetType().GetField("cmbM_KhCechaNV", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
+                                      Dim menu = CType(cmb.GetType().GetField("menu", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(cmb), ContextMenuStrip)
+                                      menu.Items.Cast(Of ToolStripItem).Single(Function(i) i.Text = wybor).PerformClick()
+                                      menu.Close()
+                                  End If
+                                  ProgramStart.Kliknij(f.Controls.Find(If(wybor Is Nothing, "bt_anuluj", "Zapisz_konfig"), True).Single())
+                                  Return True
+                              End Function)
+            p.Kliknij("mnu_konfiguracja")
+        End Using
+        Return stan
+    End Function
+
     <Fact>
-    Public Sub ZapisanaFakturaKontrahentaZCechaJestProponowanaDoWysylki()
-        Dim baza = NowaBaza()
-        Using c = Polaczenie(baza)
-            ' The program's configuration names the customer attribute; customer 1 (FS 1/2026, id 3)
-            ' gets it, customer 3 (FS 2/2026, id 5) does not.
-            Dim konf As New fenrerex.Wspolne_RALSAZA.Konfiguracja_RALSAZA(c, 3, 4)
-            konf.VInt2 = 2
-            Assert.True(konf.WriteConfig())
-            Dim cmd As New SqlCommand("INSERT INTO dbo.sl_CechaKh (ckh_Id, ckh_Nazwa) VALUES (@id, @nazwa); INSERT INTO dbo.kh_CechaKh (ck_IdCecha, ck_IdKhnt) VALUES (@id, @kh)", c)
-            cmd.Parameters.AddWithValue("@id", 2)
-            cmd.Parameters.AddWithValue("@nazwa", "EDI Navireo")
-            cmd.Parameters.AddWithValue("@kh", 1)
-            cmd.ExecuteNonQuery()
+    Public Sub NaBazieNavireoCechaZKonfiguracjiProponujeWysylkeZapisanejFaktury()
+        ' A Subiekt database (as GTDEMO): the attribute can't be chosen.
+        Using p = ProgramStart.Uruchom()
+            Assert.StartsWith("False:", CechaWKonfiguracji(p))
+        End Using
+        ' The Navireo sample database: the user chooses the attribute that customer 1 (FS 1/2026,
+        ' id 3) holds and customer 3 (FS 2/2026, id 5) doesn't; it is kept after a restart.
+        Dim baza = NowaBaza("NAVDEMO")
+        Using p = ProgramStart.Uruchom(baza)
+            Assert.Equal("True:Nie używaj integracji z Navireo", CechaWKonfiguracji(p, "EDI automatycznie"))
+            p.Ponownie()
+            Assert.Equal("True:EDI automatycznie", CechaWKonfiguracji(p))
         End Using
         Dim wyjscie As String = ""
         Assert.Equal({"/NFS", "TzNV3:"}, Uruchom(wyjscie, "ClassEDIDokZdarzenie PoZapisieObiektu 3 --odpowiedz tak --db", baza).Skip(1))

@@ -9,7 +9,7 @@ Namespace fenrerex
     Public Class GT_SferaGT
         ''' <summary>The running ERP session; Nothing before SferaStart and after ZamknijSfera.</summary>
         Public oSGT As InsERT.Subiekt = Nothing
-        ''' <summary>The host application when the program runs inside the ERP host; Nothing here.</summary>
+        ''' <summary>The ERP's Navireo application on a Navireo database (Myconn.Navireo); Nothing otherwise.</summary>
         Public oNav As InsERT.Navireo = Nothing
         ''' <summary>The message of the last failed call (SferaStart, UstawMagazyn).</summary>
         Public OstatniKomunikatBledu As String = ""
@@ -44,6 +44,7 @@ Namespace fenrerex
                 oGT.OperatorHaslo = If(Myconn.GTUserHaslo, "")
                 oSGT = oGT.Uruchom()
                 PolaczenieStr = GT_BAZY_DANYCH.PolaczenieString(Myconn)
+                oNav = If(Myconn.Navireo, New InsERT.Navireo(PolaczenieStr, Myconn.GTUserId, oSGT.MagazynId), Nothing)
                 Return True
             Catch ex As Exception
                 oSGT = Nothing
@@ -134,6 +135,7 @@ Namespace fenrerex
                 oSGT.Zakoncz()
                 oSGT = Nothing
             End If
+            oNav = Nothing
         End Sub
     End Class
 End Namespace

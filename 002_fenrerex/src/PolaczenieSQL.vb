@@ -11,8 +11,9 @@ Namespace GT_BAZY_DANYCH
         ''' <summary>
         ''' Builds the connection string from Myconn's server, database and login (SqlSrv,
         ''' SqlBaza, WinAuth, SqlLogin, SqlHaslo), opens Myconn.SqlConn and reads the ERP database
-        ''' version into Myconn.GTWersja (dbo.ins_wersja). Shows the error and returns False when
-        ''' the database can't be opened.
+        ''' version into Myconn.GTWersja and its edition into Myconn.Navireo (dbo.ins_wersja,
+        ''' wer_Program 'Navireo'). Shows the error and returns False when the database can't be
+        ''' opened.
         ''' </summary>
         Public Function UstawSQL(ByRef Myconn As Wspolne_RALSAZA.StructBazaSQL_NonCOM, ByVal Reg_Proj As String, ByVal Okno As Form) As Boolean
             Myconn.ConnectionString = PolaczenieString(Myconn)
@@ -27,6 +28,10 @@ Namespace GT_BAZY_DANYCH
                 Myconn.SqlConn.Open()
                 Using cmd As New SqlCommand("SELECT ISNULL(MAX(wer_Wersja),0) AS wer_Wersja FROM dbo.ins_wersja", Myconn.SqlConn)
                     Myconn.GTWersja = Convert.ToInt32(cmd.ExecuteScalar())
+                End Using
+                Using cmd As New SqlCommand("SELECT COUNT(*) FROM dbo.ins_wersja WHERE wer_Program=@Program", Myconn.SqlConn)
+                    cmd.Parameters.AddWithValue("@Program", "Navireo")
+                    Myconn.Navireo = Convert.ToInt32(cmd.ExecuteScalar()) > 0
                 End Using
             Catch ex As Exception
                 Wspolne_RALSAZA.blad(If(String.IsNullOrEmpty(Reg_Proj), "", Reg_Proj & ": ") & "Błąd połączenia z bazą danych " & Myconn.SqlBaza & " na serwerze " & Myconn.SqlSrv, ex)

@@ -1,5 +1,5 @@
 ' Stands in for the ERP's API (namespace InsERT): what the ERP host hands to a plug-in: the
-' running application (Navireo: database connection, operator, warehouse), a module window
+' running application (Navireo: database connection, operator, warehouse, its managers), a module window
 ' with its document list (Modul: the rows the user selected), and the licence text object.
 ' The host stand-in makes them with New Navireo(connection string, operator id, warehouse id)
 ' and New Modul(navireo, document ids ...).
@@ -9,6 +9,8 @@ Namespace InsERT
         Private ReadOnly mSesja As Sesja
         Private ReadOnly mBaza As NavireoBaza
         Private ReadOnly mDokumenty As SuDokumentyManager
+        Private ReadOnly mKontrahenci As KontrahenciManager
+        Private ReadOnly mTowary As TowaryManager
 
         ''' <summary>
         ''' The application as the host runs it: the ERP database (a SqlClient connection string
@@ -20,6 +22,8 @@ Namespace InsERT
             mSesja.Aplikacja = Me
             mBaza = New NavireoBaza(PolaczenieStr)
             mDokumenty = New SuDokumentyManager(mSesja)
+            mKontrahenci = New KontrahenciManager(mSesja)
+            mTowary = New TowaryManager(mSesja)
         End Sub
 
         Public ReadOnly Property Baza As NavireoBaza
@@ -44,6 +48,19 @@ Namespace InsERT
         Public ReadOnly Property SuDokumentyManager As SuDokumentyManager
             Get
                 Return mDokumenty
+            End Get
+        End Property
+
+        ''' <summary>Customers and products of the application (the pickers' F2 adds through them).</summary>
+        Public ReadOnly Property KontrahenciManager As KontrahenciManager
+            Get
+                Return mKontrahenci
+            End Get
+        End Property
+
+        Public ReadOnly Property TowaryManager As TowaryManager
+            Get
+                Return mTowary
             End Get
         End Property
     End Class

@@ -88,6 +88,8 @@ Public Class Baza
                         Throw New TsqlError(ex.Number, "schema.sql: " & ex.Message & " (statement: " & Left(b.LastSql, 300) & ")")
                     End Try
                 Next
+                ' A database named NAVDEMO... is the ERP's Navireo edition, with the same schema and sample data.
+                If name.StartsWith("NAVDEMO", StringComparison.OrdinalIgnoreCase) Then b.Exec("UPDATE ins_wersja SET wer_Program='Navireo'")
                 b.Exec("COMMIT")
             End If
         End Using

@@ -69,7 +69,9 @@
 --   dok_Vat : VAT summary rows of a document in dv_Lp order. dv_Rodzaj 0 ordinary row,
 --       corrections hold three rows per rate: 1 before, 2 the correction (difference),
 --       3 after.
---   ins_wersja : the ERP database version number the program compares (GTWersja).
+--   ins_wersja : the ERP database version number the program compares (GTWersja) and its
+--       edition, wer_Program 'Subiekt' or 'Navireo' (Myconn.Navireo); the stand-in makes a
+--       database whose name begins with NAVDEMO as 'Navireo'.
 -- =====================================================================================
 
 
@@ -589,7 +591,7 @@ INSERT INTO sl_PrzyczynaKorekty (pkr_Id, pkr_Nazwa) VALUES
     (2, 'Rabat potransakcyjny'),
     (3, 'Błędna cena');
 
-INSERT INTO sl_CechaKh (ckh_Id, ckh_Nazwa) VALUES (1, 'EDI');
+INSERT INTO sl_CechaKh (ckh_Id, ckh_Nazwa) VALUES (1, 'EDI'), (2, 'EDI automatycznie');
 
 INSERT INTO sl_CechaTw (ctw_Id, ctw_Nazwa) VALUES (1, 'Usługa jednorazowa');
 
@@ -634,8 +636,9 @@ INSERT INTO kh__Kontrahent (kh_Id, kh_Symbol, kh_Rodzaj, kh_IdGrupa, kh_Cena, kh
 INSERT INTO kh_parametrG (khp_Id, khp_Nazwa1, khp_Nazwa2, khp_Nazwa3, khp_Nazwa4, khp_Nazwa5, khp_Nazwa6, khp_Nazwa7, khp_Nazwa8)
 VALUES (1, 'GLN/ILN Centrali', 'GLN/ILN Oddziału', 'CodeByBuyer', 'Kontrahent BIC', 'Synchronizacja Tw', '', '', '');
 
--- Customers 1 and 3 carry the feature EDI.
-INSERT INTO kh_CechaKh (ck_IdCecha, ck_IdKhnt) VALUES (1, 1), (1, 3);
+-- Customers 1 and 3 carry the feature EDI; customer 1 also "EDI automatycznie" (the attribute
+-- for the plug-in's automatic send of FS/KFS on a Navireo database).
+INSERT INTO kh_CechaKh (ck_IdCecha, ck_IdKhnt) VALUES (1, 1), (1, 3), (2, 1);
 
 -- ---------------------------------------------------------------- products
 INSERT INTO tw_Parametr (twp_Id, twp_Nazwa1, twp_Nazwa2, twp_Nazwa3, twp_Nazwa4, twp_Nazwa5, twp_Nazwa6, twp_Nazwa7, twp_Nazwa8,
@@ -823,7 +826,7 @@ INSERT INTO ins_ident (ido_Nazwa, ido_Wartosc) VALUES
     ('pw_Dane', 0),
     ('pw_Pole', 0),
     ('rb__RachBankowy', 1),
-    ('sl_CechaKh', 1),
+    ('sl_CechaKh', 2),
     ('sl_CechaTw', 1),
     ('sl_Kategoria', 2),
     ('sl_Magazyn', 2),
