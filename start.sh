@@ -29,6 +29,6 @@ export MONO_IOMAP=all
 # The program reads and writes numbers and dates the Polish way (decimal comma), as on its users' machines.
 export LANG=pl_PL.UTF-8
 locale -a 2>/dev/null | grep -qi '^pl_PL.utf8$' || echo "The locale pl_PL.UTF-8 is missing (Mono then writes text as ASCII): sudo locale-gen pl_PL.UTF-8" >&2
-export RALSAZA_UPDATE_MANIFEST=$here/stubs/update/ZENTALIO.xml
+export RALSAZA_UPDATE_MANIFEST=${RALSAZA_UPDATE_MANIFEST-$here/stubs/update/ZENTALIO.xml}
 export RALSAZA_LICENSE_SERVER=$here/stubs/license/license_server.xml
 exec mono --debug "$exe" "$@"
