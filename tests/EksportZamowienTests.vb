@@ -258,20 +258,7 @@ Public Class EksportZamowienTests
             wiersz("do_Duplikat") = True
             wiersz("do_DataDuplikat") = New Date(2026, 1, 16)
             ' No order came by EDI: the user maps the invoice lines to the buyer's order lines 10, 20.
-            Dim mapowanie As New List(Of String)
-            Using o As New Odpowiadacz(Function(f)
-                                           If Not ProgramStart.Gotowe(f) Then Return False
-                                           If f.GetType().Name <> "fm_DokLpZam" Then Return OdpowiedzNaLiscie(f, Nothing)
-                                           Dim dok = CType(f.GetType().GetField("DtDokGT").GetValue(f), DataTable)
-                                           For Each r As DataRow In dok.Rows
-                                               mapowanie.Add(r("glg_Info").ToString)
-                                               r("glg_KhId") = 10 * CInt(r("glg_iParam3"))
-                                           Next
-                                           ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Name = "bt_ok"))
-                                           Return True
-                                       End Function)
-                p.Kliknij("bt_generuj")
-            End Using
+            Dim mapowanie = GenerujZLiniamiZamowienia(p, Function(r) 10 * CInt(r("glg_iParam3")))
             Assert.Equal({"Kawa ziarnista 1 kg", "Cukier biały 1 kg"}, mapowanie.ToArray())
 
             Dim x As New XmlDocument
@@ -350,20 +337,7 @@ Public Class EksportZamowienTests
             p.Kliknij("RB_ZK_POTW_OUT")
             Dodaj(p, "ZK 3/2026")
             ' The sugar line has no usable order line of its own: the user is asked and gives it line 1.
-            Dim zapytano As New List(Of String)
-            Using New Odpowiadacz(Function(f)
-                                      If Not ProgramStart.Gotowe(f) Then Return False
-                                      If f.GetType().Name <> "fm_DokLpZam" Then Return OdpowiedzNaLiscie(f, Nothing)
-                                      For Each r As DataRow In CType(f.GetType().GetField("DtDokGT").GetValue(f), DataTable).Rows
-                                          zapytano.Add(r("glg_Info").ToString)
-                                          r("glg_KhId") = 1
-                                      Next
-                                      ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Name = "bt_ok"))
-                                      Return True
-                                  End Function)
-                p.Kliknij("bt_generuj")
-            End Using
-            Assert.Equal({"Cukier biały 1 kg"}, zapytano.ToArray())
+            Assert.Equal({"Cukier biały 1 kg"}, GenerujZLiniamiZamowienia(p, Function(r) 1).ToArray())
             Dim x As New XmlDocument
             x.Load(Assert.Single(Directory.GetFiles(Path.Combine(p.Katalog, "ZKPotw"))))
             Dim pozycja = x.SelectSingleNode("//OrderResponse-Lines/Line/Line-Item")
@@ -462,6 +436,27 @@ Public Class EksportZamowienTests
                 End Using
             Next
         End Try
+    End Function
+
+    ''' <summary>
+    ''' bt_generuj, where the line-number window (fm_DokLpZam) asks: the user gives each document line
+    ''' shown the order line numer(line); any other window Yes, else OK. Returns the lines asked about.
+    ''' </summary>
+    Private Shared Function GenerujZLiniamiZamowienia(p As ProgramStart, numer As Func(Of DataRow, Integer)) As List(Of String)
+        Dim zapytano As New List(Of String)
+        Using New Odpowiadacz(Function(f)
+                                  If Not ProgramStart.Gotowe(f) Then Return False
+                                  If f.GetType().Name <> "fm_DokLpZam" Then Return OdpowiedzNaLiscie(f, Nothing)
+                                  For Each r As DataRow In CType(f.GetType().GetField("DtDokGT").GetValue(f), DataTable).Rows
+                                      zapytano.Add(r("glg_Info").ToString)
+                                      r("glg_KhId") = numer(r)
+                                  Next
+                                  ProgramStart.Kliknij(Wszystkie(Of Button)(f).Single(Function(b) b.Name = "bt_ok"))
+                                  Return True
+                              End Function)
+            p.Kliknij("bt_generuj")
+        End Using
+        Return zapytano
     End Function
 
     ''' <summary>bt_generuj; every window answered Yes, else OK. Returns the texts of the windows.</summary>
