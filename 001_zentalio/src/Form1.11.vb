@@ -180,7 +180,7 @@ Partial Public Class Form1
                     iddok = newiddok()
                     RekDT.Item("do_id") = iddok
                     RekDT.Item("do_id_org") = SuDok.Identyfikator
-                    kons = OSF.KhManager.WczytajKontrahenta(SuDok.KontrahentId)
+                    If kons Is Nothing Then kons = OSF.KhManager.WczytajKontrahenta(SuDok.KontrahentId)
                     If DaneZK IsNot Nothing Then
                         CodeByBuyer = DaneZK.CodeByBuyer
                     End If
@@ -566,6 +566,16 @@ Partial Public Class Form1
                 Catch ex As Exception
                     Wspolne_RALSAZA.blad("Błąd wczytania dokumentu o ID: " & dokID.ToString, ex, Nothing, Nothing)
                 End Try
+            End If
+            If SuDok IsNot Nothing Then
+                SuDok.Zamknij()
+                Marshal.ReleaseComObject(SuDok)
+                SuDok = Nothing
+            End If
+            If kons IsNot Nothing Then
+                kons.Zamknij()
+                Marshal.ReleaseComObject(kons)
+                kons = Nothing
             End If
         Next
 
