@@ -160,6 +160,7 @@ Partial Public Class Form1
             ' If the user cancels, or the picked item has no symbol, the function returns "" at
             ' once. Both the EAN update and the buyer-code update are skipped.
             If TwId < 0 OrElse String.IsNullOrEmpty(wynik) Then
+                FrmWybor.Dispose()
                 znajdz_tw = ""
                 Exit Function
             End If
@@ -198,6 +199,7 @@ Partial Public Class Form1
                     End If
                 End If
                 If TwId < 0 OrElse String.IsNullOrEmpty(wynik) Then
+                    FrmWybor.Dispose()
                     znajdz_tw = ""
                     Exit Function
                 End If
@@ -293,7 +295,7 @@ Partial Public Class Form1
 
         ' Writes the buyer's code onto the item only when it was matched by symbol, barcode or
         ' supplier symbol.
-        If konf.VInt8 < 8 AndAlso (RodzajPola = 0 Or RodzajPola = 1 Or RodzajPola = 10) Then
+        If konf.VInt8 < 8 AndAlso Not String.IsNullOrEmpty(wynik) AndAlso (RodzajPola = 0 Or RodzajPola = 1 Or RodzajPola = 10) Then
             TmpStr = podaj_iln_kh(3, oKhTmp2)
             ' This mapping differs from the lookup one: 0-7 are used as is (0 = tw_Pole1 ... 7 =
             ' tw_Pole8), and 10 or more gets +10, so 11 becomes 21, extended row 1. Values 8 and 9
