@@ -350,6 +350,11 @@ Partial Public Class Form1
                 If Demo And nSrcDocPoz > 1 Then Exit For
 
                 'zmiana zasad - nie przekazujemy eanu dla usług
+                If oTow IsNot Nothing Then
+                    oTow.Zamknij()
+                    Marshal.ReleaseComObject(oTow)
+                    oTow = Nothing
+                End If
                 If Not oPoz.UslugaJednorazowa AndAlso Not IsDBNull(oPoz.TowarId) Then
                     oTow = OSF.TwManager.WczytajTowar(oPoz.TowarId)
                     bufGTIN = obetnij(oTow.KodyKreskowe.Podstawowy, 14)  'GTIN KOD TOWARU
@@ -631,6 +636,12 @@ Partial Public Class Form1
         Catch ex As Exception
             blad("Błąd zapisu dokumentu/pozycji Avizo Do późniejszego wykorzystania", ex)
         End Try
+        If Adr_K0.Identyfikator <> Adr_k1.Identyfikator Then
+            Adr_k1.Zamknij()
+            Marshal.ReleaseComObject(Adr_k1)
+        End If
+        Adr_K0.Zamknij()
+        Marshal.ReleaseComObject(Adr_K0)
         Return AwizoWysylkiXML
     End Function
 
