@@ -163,7 +163,7 @@ gr1:
 			Dnav = oDoc.DataMagazynowa
 		End If
 
-		wnr_Wydania = NumerPelnyObciety(CStr(DocInf.Cells("do_NumerWZ").Value), oKh.NIP.ToString, odbiorca.NIP.ToString)
+		wnr_Wydania = NumerPelnyObciety(If(IsDBNull(DocInf.Cells("do_NumerWZ").Value), "", CStr(DocInf.Cells("do_NumerWZ").Value)), oKh.NIP.ToString, odbiorca.NIP.ToString)
 		ns = oDoc.NumerPelny
 		' When the own NIP is on the KlientNIPFSKFSMyslnikShlash list, slashes in the number
 		' become hyphens. ns feeds both InvoiceNumber and the file name at 963, so both change
@@ -477,6 +477,7 @@ gr1:
 					' the first line, just like the exported lines.
 					TabelkaVatNaKorekty.DodajKorPoz(oPozK)
 					jm = ""
+					If Not oTw Is Nothing Then oTw.Zamknij() : Marshal.ReleaseComObject(oTw) : oTw = Nothing
 					If oPozK.UslugaJednorazowa = False Then
 						If IsDBNull(oPozK.TowarId) = False Then
 							oTw = OSF.TwManager.WczytajTowar(oPozK.TowarId)
@@ -713,6 +714,7 @@ gr1:
 					jm = ""
 					If Demo And lp > 1 Then Exit For
 
+					If Not oTw Is Nothing Then oTw.Zamknij() : Marshal.ReleaseComObject(oTw) : oTw = Nothing
 					If oPoz.UslugaJednorazowa = False AndAlso Not IsDBNull(oPoz.TowarId) Then
 						oTw = OSF.TwManager.WczytajTowar(oPoz.TowarId)
 						jm = obetnij(oTw.KodyKreskowe.Podstawowy, 14)
@@ -885,6 +887,10 @@ gr1:
 			End If
 		Catch ex As Exception
 			blad("Błąd tworzenia zawartości pozycji XML", ex, Nothing, Nothing)
+			If Not oTw Is Nothing Then
+				oTw.Zamknij()
+				Marshal.ReleaseComObject(oTw)
+			End If
 			If oKh.Identyfikator = odbiorca.Identyfikator Then
 				If Not oKh Is Nothing Then
 					oKh.Zamknij()
@@ -1154,6 +1160,21 @@ gr1:
 		Catch ex As Exception
 			blad("Błąd zapisu dokumentu/pozycji faktury do późniejszego wykorzystania", ex, Nothing, Nothing)
 		End Try
+		If oKh.Identyfikator = odbiorca.Identyfikator Then
+			If Not oKh Is Nothing Then
+				oKh.Zamknij()
+				Marshal.ReleaseComObject(oKh)
+			End If
+		Else
+			If Not oKh Is Nothing Then
+				oKh.Zamknij()
+				Marshal.ReleaseComObject(oKh)
+			End If
+			If Not odbiorca Is Nothing Then
+				odbiorca.Zamknij()
+				Marshal.ReleaseComObject(odbiorca)
+			End If
+		End If
 		fs_xml_edixml = XML_FS_Zap_
 	End Function
 
