@@ -253,6 +253,11 @@ Partial Public Class Form1
                 ' In demo mode only the first document line is exported.
                 If Demo And pozL > 1 Then Exit For
 
+                If oTw IsNot Nothing Then
+                    oTw.Zamknij()
+                    Marshal.ReleaseComObject(oTw)
+                    oTw = Nothing
+                End If
                 ' One-off services and lines without a product have no product to load, so the LIN
                 ' code is empty.
                 If oPoz_Potw.UslugaJednorazowa = False AndAlso Not IsDBNull(oPoz_Potw.TowarId) Then
@@ -577,6 +582,22 @@ Partial Public Class Form1
         Catch ex As Exception
             blad("Błąd zapisu dokumentu/pozycji faktury do późniejszego wykorzystania", ex, Nothing, Nothing)
         End Try
+
+        If oKh_Potw.Identyfikator = oKh_Zamaw.Identyfikator Then
+            If oKh_Potw IsNot Nothing Then
+                oKh_Potw.Zamknij()
+                Marshal.ReleaseComObject(oKh_Potw)
+            End If
+        Else
+            If oKh_Potw IsNot Nothing Then
+                oKh_Potw.Zamknij()
+                Marshal.ReleaseComObject(oKh_Potw)
+            End If
+            If oKh_Zamaw IsNot Nothing Then
+                oKh_Zamaw.Zamknij()
+                Marshal.ReleaseComObject(oKh_Zamaw)
+            End If
+        End If
 
         Return tmpWarunekEksportuDodOpisowych
 
