@@ -68,6 +68,10 @@ Partial Public Class Form1
 
         Catch ex As Exception
             blad("Błąd wczytania kontrahenta", ex, Nothing, Nothing)
+            If oKh IsNot Nothing Then
+                oKh.Zamknij()
+                Marshal.ReleaseComObject(oKh)
+            End If
             Return False
         End Try
 
@@ -242,6 +246,10 @@ Partial Public Class Form1
             sfNode.AppendChild(xmlDoc.CreateElement("ILN")).AppendChild(xmlDoc.CreateTextNode(obetnij(konf.VStr4.Trim, 13)))
         Catch ex As Exception
             blad("Błąd tworzenia nagłówka XML", ex, Nothing, Nothing)
+            If oKhOdb IsNot Nothing Then
+                oKhOdb.Zamknij()
+                Marshal.ReleaseComObject(oKhOdb)
+            End If
             If oKh IsNot Nothing Then
                 oKh.Zamknij()
                 Marshal.ReleaseComObject(oKh)
@@ -420,6 +428,11 @@ Partial Public Class Form1
                     itemNode.AppendChild(xmlDoc.CreateElement("ExpectedDeliveryTime")).AppendChild(xmlDoc.CreateTextNode("00:00"))
 
                 End If
+                If oTw IsNot Nothing Then
+                    oTw.Zamknij()
+                    Marshal.ReleaseComObject(oTw)
+                    oTw = Nothing
+                End If
                 lp += 1
 
 
@@ -430,6 +443,14 @@ Partial Public Class Form1
             End If
         Catch ex As Exception
             blad("Błąd tworzenia zawartości pozycji XML", ex, Nothing, Nothing)
+            If oTw IsNot Nothing Then
+                oTw.Zamknij()
+                Marshal.ReleaseComObject(oTw)
+            End If
+            If oKhOdb IsNot Nothing Then
+                oKhOdb.Zamknij()
+                Marshal.ReleaseComObject(oKhOdb)
+            End If
 
             If oKh IsNot Nothing Then
                 oKh.Zamknij()
@@ -445,6 +466,10 @@ Partial Public Class Form1
             summaryNode.AppendChild(xmlDoc.CreateElement("TotalLines")).AppendChild(xmlDoc.CreateTextNode((lp - 1).ToString))
         Catch ex As Exception
             blad("Błąd tworzenia zawartości podsumowania XML", ex, Nothing, Nothing)
+            If oKhOdb IsNot Nothing Then
+                oKhOdb.Zamknij()
+                Marshal.ReleaseComObject(oKhOdb)
+            End If
 
 
             If oKh IsNot Nothing Then
@@ -489,6 +514,14 @@ Partial Public Class Form1
 
         ' Earlier failures return False on their own, so at this point only a failed save gives
         ' False.
+        If oKhOdb IsNot Nothing Then
+            oKhOdb.Zamknij()
+            Marshal.ReleaseComObject(oKhOdb)
+        End If
+        If oKh IsNot Nothing Then
+            oKh.Zamknij()
+            Marshal.ReleaseComObject(oKh)
+        End If
         Return CanExportZK
     End Function
 
