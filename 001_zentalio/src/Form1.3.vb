@@ -316,13 +316,13 @@ p:
         ' konf.VInt4, VInt5 and VInt6 are zero-based field numbers, so 0 checks khp_Nazwa1 and 7
         ' checks khp_Nazwa8; values outside 0..7 name no column. A field counts as set when its
         ' label is non-empty.
-        If (Not wynik) OrElse String.IsNullOrEmpty(dtt.Rows(0).Item("khp_Nazwa" & (konf.VInt5 + 1).ToString).ToString) OrElse String.IsNullOrEmpty(dtt.Rows(0).Item("khp_Nazwa" & (konf.VInt4 + 1).ToString).ToString) OrElse String.IsNullOrEmpty(dtt.Rows(0).Item("khp_Nazwa" & (konf.VInt6 + 1).ToString).ToString) Then
+        If (Not wynik) OrElse dtt.Rows.Count = 0 OrElse String.IsNullOrEmpty(dtt.Rows(0).Item("khp_Nazwa" & (konf.VInt5 + 1).ToString).ToString) OrElse String.IsNullOrEmpty(dtt.Rows(0).Item("khp_Nazwa" & (konf.VInt4 + 1).ToString).ToString) OrElse String.IsNullOrEmpty(dtt.Rows(0).Item("khp_Nazwa" & (konf.VInt6 + 1).ToString).ToString) Then
             ILNustawione = False
             Wspolne_RALSAZA.blad("Nie są prawidłowo ustawione i zainicjowane w programie pola własne GLN Kontrahentów." & Wspolne_RALSAZA.NewLine(1) & "Import/Eksport danych nie będzie możliwy", Nothing, Nothing, Nothing)
         Else
             ILNustawione = True
         End If
-
+        Return ILNustawione
     End Function
 
 
