@@ -194,7 +194,7 @@ Partial Public Class Form1
         dt3.Visible = False
     End Sub
     Private Sub dane_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles DGVdane.CellClick
-        If e.ColumnIndex = 12 And dt2picker Then
+        If e.ColumnIndex = 12 And dt2picker And e.RowIndex >= 0 Then
             If dt1.Visible Then dt1.Visible = False
             dt1.Size = DGVdane.CurrentCell.Size
             ' The grid cell rectangle is relative to the grid, so the grid's Location is added to
@@ -236,7 +236,7 @@ Partial Public Class Form1
                 dt3.Visible = False
             End If
         End If
-        If e.ColumnIndex = 13 And dt2picker Then
+        If e.ColumnIndex = 13 And dt2picker And e.RowIndex >= 0 Then
             If dt3.Visible Then dt3.Visible = False
             dt3.Size = DGVdane.CurrentCell.Size
             dt3.Top = DGVdane.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, True).Top + DGVdane.Location.Y
@@ -302,7 +302,7 @@ Partial Public Class Form1
                 If IsDBNull(DGVdane.Rows(wie).Cells("do_NrZam").Value) Then
                     DGVdane.Rows(wie).Cells("do_NrZam").Style.BackColor = Color.LightPink
                 Else
-                    If String.IsNullOrEmpty(DGVdane.Rows(wie).Cells("do_NrZam").Value) Then DGVdane.Rows(wie).Cells("do_NrZam").Style.BackColor = Color.LightPink
+                    If String.IsNullOrEmpty(DGVdane.Rows(wie).Cells("do_NrZam").Value) Then DGVdane.Rows(wie).Cells("do_NrZam").Style.BackColor = Color.LightPink Else DGVdane.Rows(wie).Cells("do_NrZam").Style.BackColor = Color.White
                 End If
 
 
@@ -312,7 +312,7 @@ Partial Public Class Form1
                     If IsDBNull(DGVdane.Rows(wie).Cells("do_NrKoryg").Value) Then
                         DGVdane.Rows(wie).Cells("do_NrKoryg").Style.BackColor = Color.LightPink
                     Else
-                        If String.IsNullOrEmpty(DGVdane.Rows(wie).Cells("do_NrKoryg").Value) Then DGVdane.Rows(wie).Cells("do_NrKoryg").Style.BackColor = Color.LightPink
+                        If String.IsNullOrEmpty(DGVdane.Rows(wie).Cells("do_NrKoryg").Value) Then DGVdane.Rows(wie).Cells("do_NrKoryg").Style.BackColor = Color.LightPink Else DGVdane.Rows(wie).Cells("do_NrKoryg").Style.BackColor = Color.White
                     End If
                     'Data Wystawienia faktury korygowanej
                     If IsDBNull(DGVdane.Rows(wie).Cells("do_DataWystKoryg").Value) Then
