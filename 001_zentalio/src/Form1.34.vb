@@ -229,8 +229,8 @@ BladPakYszDokObcby:
         ' values see it False.
         NicNieRobRBZKIN = False
         tx_DodZamNR.Text = SDodZamNr
-        tx_DodWZNR.Text = SDodWZNr
         dt_DodWZDt.Value = SDodWZDt
+        tx_DodWZNR.Text = SDodWZNr
         tx_DodDokZwrotNr.Text = SDodZwrotNr
         tx_DodPowodKorekty.Text = SDodPowodKorekty
         dt_DodZamDt.Value = SDodZamDt
@@ -328,13 +328,16 @@ BladPakYszDokObcby:
                         tx_DodPowodKorekty.Text = ""
                     End If
 
-                    ' When the stored flag is null, the checkbox keeps the state left by the
-                    ' previously entered row.
+                    ' When the stored flag is null, the checkbox is cleared.
                     If Not IsDBNull(drv.Cells("do_KFSWspolnyPowod").Value) Then
                         ch_DodKFS_WspolnyPowodKorekty.Checked = drv.Cells("do_KFSWspolnyPowod").Value
+                    Else
+                        ch_DodKFS_WspolnyPowodKorekty.Checked = False
                     End If
                     If Not IsDBNull(drv.Cells("do_KFSPowodKorektySubiekt").Value) Then
                         ch_DodKFS_PrzyczKorSubiekt.Checked = drv.Cells("do_KFSPowodKorektySubiekt").Value
+                    Else
+                        ch_DodKFS_PrzyczKorSubiekt.Checked = False
                     End If
                 End If
                 ' The F2 hint is shown only for corrections in EDI version 3 or 4.
@@ -416,6 +419,7 @@ BladPakYszDokObcby:
                     g.DrawImage(d, 0, 0, rect, GraphicsUnit.Pixel)
                     g.Dispose()
                 Next
+                d.Dispose()
             Else
                 blad("Błąd ładowania obrazków flagi.bmp", Nothing, Nothing, Nothing)
             End If
@@ -436,10 +440,13 @@ BladPakYszDokObcby:
         ' assembly X. A missing or unreadable resource yields Nothing.
         Dim NazwaZas As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name & "." & nazwa
         Try
-            Dim stream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(NazwaZas)
-            If Not stream Is Nothing Then
-                rtrn = System.Drawing.Bitmap.FromStream(stream)
-            End If
+            Using stream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(NazwaZas)
+                If Not stream Is Nothing Then
+                    Using obraz As Image = System.Drawing.Bitmap.FromStream(stream)
+                        rtrn = New Bitmap(obraz)
+                    End Using
+                End If
+            End Using
         Catch ex As Exception
             rtrn = Nothing
         End Try
