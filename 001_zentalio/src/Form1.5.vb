@@ -253,7 +253,7 @@ Partial Public Class Form1
         Dim instream As ZipInputStream    'otwierany plik wejściowy
         Dim archiwum As ZipFile
         Dim wpis As ZipEntry              'wpis w pliku ZIP
-        Dim outstream As FileStream       'plik tymczasowy do rozpakowania
+        Dim outstream As FileStream = Nothing       'plik tymczasowy do rozpakowania
 
         Try
             ' ZipFile is opened only to reject a file that is not a readable archive before
@@ -274,10 +274,11 @@ Partial Public Class Form1
             wpis = instream.GetNextEntry()
         Catch ex As Exception
             blad("Błąd otwarcia pliku ZIP", ex, Nothing, Nothing)
+            instream.Close()
             Return
         End Try
 
-        Dim plik_tymczasowy As String
+        Dim plik_tymczasowy As String = Nothing
 
         While wpis IsNot Nothing
 
@@ -298,8 +299,13 @@ Partial Public Class Form1
                 outstream.Close()         'domykamy bufory wypakowania
             Catch ex As Exception
                 blad("Błąd wypakowania pliku zip", ex, Nothing, Nothing)
+                If outstream IsNot Nothing Then outstream.Close()
+                Try
+                    If plik_tymczasowy IsNot Nothing Then File.Delete(plik_tymczasowy)
+                Catch
+                End Try
                 ' An extraction error stops the whole archive. Entries after the failed one are
-                ' not imported, and the temp file for that entry is not deleted.
+                ' not imported.
                 Exit While          'wyskakujemy z pentli gdyż nie ma sensu już czytanie
             End Try
 
@@ -322,6 +328,7 @@ Partial Public Class Form1
 
             wpis = instream.GetNextEntry()         'idziemy dalej
         End While
+        instream.Close()
 
     End Sub
 
