@@ -484,6 +484,10 @@ e3:
                 ' is still added.
                 If Not String.IsNullOrEmpty(Vidodb) Then
                     If OSF.TwManager.Istnieje(Vidodb) Then
+                        If Not STW Is Nothing Then
+                            STW.Zamknij()
+                            Marshal.ReleaseComObject(STW)
+                        End If
                         STW = OSF.TwManager.Wczytaj(Vidodb)
                         Dim NTW As DataRow = DTpozycje.NewRow
                         NTW("ob_doid") = NNrDok
