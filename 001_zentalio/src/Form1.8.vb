@@ -346,6 +346,10 @@ Partial Public Class Form1
                     ' (TotalLines) can exceed the number of line rows added.
                     If Not String.IsNullOrEmpty(Kod) Then
                         If OSF.TwManager.Istnieje(Kod) Then
+                            If Not tw Is Nothing Then
+                                tw.Zamknij()
+                                Marshal.ReleaseComObject(tw)
+                            End If
                             tw = OSF.TwManager.Wczytaj(Kod)
                             krow = DTpozycje.NewRow
                             krow("ob_doid") = IdDok
