@@ -56,7 +56,7 @@ Public Class fm_DokLpZam
     End Sub
     Private Sub dgvDokEdi_cell_Paint(sender As Object, e As DataGridViewCellPaintingEventArgs) Handles dgvDokEDI.CellPainting
         If e.RowIndex >= 0 Then
-            If dgvDok.Columns(e.ColumnIndex).Name = "glg_KhId" Then
+            If dgvDokEDI.Columns(e.ColumnIndex).Name = "glg_KhId" Then
                 dgvDokEDI.Rows(e.RowIndex).Cells("glg_KhId").Style.BackColor = Color.LightGreen
             End If
         End If
@@ -69,7 +69,7 @@ Public Class fm_DokLpZam
             OrElse SprawdzCzyJestNumer(dgvDok.Rows(RowIndex).Cells("glg_KhId").Value) = False Then
             dgvDok.Rows(RowIndex).Cells("glg_KhId").Style.BackColor = Color.LightPink
         Else
-            If dgvDok.Rows(RowIndex).Cells("glg_PrgId").Value < 3 Then
+            If Not IsDBNull(dgvDok.Rows(RowIndex).Cells("glg_PrgId").Value) AndAlso dgvDok.Rows(RowIndex).Cells("glg_PrgId").Value < 3 Then
                 dgvDok.Rows(RowIndex).Cells("glg_KhId").Style.BackColor = Color.LightYellow
             Else
                 dgvDok.Rows(RowIndex).Cells("glg_KhId").Style.BackColor = Color.White
