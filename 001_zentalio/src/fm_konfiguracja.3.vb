@@ -246,9 +246,10 @@ Partial Public Class fm_konfiguracja
         Dim Ok As Boolean = True
 
         Try
-            Dim regKey1 As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey("Control Panel\\Desktop", True)
-            regKey1.SetValue("ForegroundFlashCount", 0)
-            regKey1.SetValue("ForegroundLockTimeout", 0)
+            Using regKey1 As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey("Control Panel\\Desktop", True)
+                regKey1.SetValue("ForegroundFlashCount", 0)
+                regKey1.SetValue("ForegroundLockTimeout", 0)
+            End Using
         Catch ex As Exception
             Ok = False
         End Try
