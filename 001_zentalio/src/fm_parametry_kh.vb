@@ -30,12 +30,13 @@ Public Class fm_parametry_kh
         End If
 
         ' Only the last returned partner is kept.
+        Dim NowyKhId As Integer = -1
         For Each Kontrh As GT_KhList.StrKhResult In oSql_Kh
-            oKhId = Kontrh.KhId
+            NowyKhId = Kontrh.KhId
         Next
 
-        If oKhId > 0 Then
-            If kh_wybrany(oKhId) Then
+        If NowyKhId > 0 Then
+            If kh_wybrany(NowyKhId) Then
                 bt_Zapisz.Enabled = True
                 bt_edycja.Enabled = True
                 tx_ILNCentrala.Enabled = True
@@ -358,6 +359,7 @@ Public Class fm_parametry_kh
         If oKhId > 0 Then
 
             Try
+                If oKh IsNot Nothing Then oKh.Zamknij()
                 oKh = Form1.OSF.KhManager.WczytajKontrahenta(oKhId)
                 Dim t As New System.Threading.Thread(AddressOf aktywuj_oKh)
                 t.IsBackground = True
@@ -366,7 +368,7 @@ Public Class fm_parametry_kh
                 ' aktywuj_oKh runs on its own thread while this loop keeps pumping messages every
                 ' 100 ms. The dialog keeps repainting until the editor call returns, and only then
                 ' is the partner saved and reloaded.
-                Do While t.ThreadState <> System.Threading.ThreadState.Stopped
+                Do While t.IsAlive
                     System.Threading.Thread.Sleep(100)
                     System.Windows.Forms.Application.DoEvents()
                 Loop
