@@ -303,8 +303,8 @@ Public Class konfiguracja
                 spr = False
             End If
             konf.Dispose()
-            ReadConfigKey = spr
         End If
+        ReadConfigKey = spr
     End Function
 
 
@@ -505,7 +505,7 @@ Public Class konfiguracja
     ''' error is swallowed and shows only in the return value, which callers here ignore.
     ''' </summary>
     Private Function reg_przelaczanie()
-        Dim reg As Microsoft.Win32.RegistryKey
+        Dim reg As Microsoft.Win32.RegistryKey = Nothing
         Dim spr As Boolean = True
         Try
             reg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Control Panel\\Desktop", True)
@@ -513,6 +513,8 @@ Public Class konfiguracja
             reg.SetValue("ForegroundLockTimeout", 0)
         Catch ex As Exception
             spr = False
+        Finally
+            If reg IsNot Nothing Then reg.Close()
         End Try
         Return spr
     End Function
