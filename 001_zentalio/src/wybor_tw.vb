@@ -107,6 +107,10 @@ Public Class wybor_tw
             ZnalezionyTwId = twId_Wybranego
             ZnalezionyTwNazwa = tx_GTNazwa.Text
             ZnalezionyTwSymbol = oTwSymbol
+        Else
+            ZnalezionyTwId = -1
+            ZnalezionyTwNazwa = ""
+            ZnalezionyTwSymbol = ""
         End If
 
         lb_zatwierdz.Visible = True
