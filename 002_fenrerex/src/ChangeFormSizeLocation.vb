@@ -60,7 +60,7 @@ Public Class ChangeFormSizeLocation
                     Dim idx_exist_control As Integer = -1
 
                     For i As Integer = 0 To ControlObj.Length - 1
-                        If ControlObj(i).Name = kontrolka_nazwa Then
+                        If String.Equals(ControlObj(i).Name, kontrolka_nazwa.Trim, StringComparison.OrdinalIgnoreCase) Then
                             idx_exist_control = i
                             Exit For
                         End If
@@ -113,7 +113,7 @@ Public Class ChangeFormSizeLocation
     Public Function Resize_Form(Optional ByVal New_W As Integer = -1, Optional ByVal New_H As Integer = -1) As Integer
         Dim height As Integer
         Dim width As Integer
-        If New_W < 0 Or New_H < 0 Then
+        If WinForm IsNot Nothing AndAlso (New_W < 0 Or New_H < 0) Then
             width = WinForm.Size.Width
             height = WinForm.Size.Height
         Else
