@@ -51,6 +51,9 @@ Public Class Skrypty_SQL
         dodaj_lista_skryptow = False
         dodaj_lista_skryptow_pozycje = False
         If (IO.File.Exists(nazwa_pliku)) Then
+            Pinitialized = False
+            ReDim Me.tbl_wlasne_skrypty_poz(-1)
+            ReDim Me.tbl_wlasne_skrypty(-1)
             Pfilename = nazwa_pliku
             Dim my_dekoder As New CompressedFile(nazwa_pliku, wersja_programu)
             Dim temp_str As String
@@ -67,8 +70,8 @@ Public Class Skrypty_SQL
                 End If
             End If
 
-            ' The tables are never cleared, so rows from a failed or repeated call stay, and a
-            ' later call appends to them.
+            ' The tables are cleared above, so rows from a failed call stay only until the next
+            ' call, and the tables are not marked initialized.
             If dodaj_lista_skryptow And dodaj_lista_skryptow_pozycje Then
                 res = True
                 Pinitialized = True
