@@ -418,6 +418,16 @@ uzupelnijdane:
                     MsgBox("Błąd Sfera GT wczytania dokumentu o ID: " & i.ToString & " Opis błędu: " & exp.Message, vbCritical, Reg_Proj)
                 End Try
             End If
+            If Not (Dok Is Nothing) Then
+                Dok.Zamknij()
+                Marshal.ReleaseComObject(Dok)
+                Dok = Nothing
+            End If
+            If Not (kontr Is Nothing) Then
+                kontr.Zamknij()
+                Marshal.ReleaseComObject(kontr)
+                kontr = Nothing
+            End If
         Next
         If Not (Dok Is Nothing) Then
             Dok.Zamknij()

@@ -151,7 +151,7 @@ Partial Public Class Form1
         Else
             'WZ w dokumencie
             'Konstruowanie numeru WZ
-            NumerWZ = NumerPelnyObciety(DocInf.Cells("do_NumerWZ").Value, Adr_K0.NIP.ToString, Adr_k1.NIP.ToString)
+            NumerWZ = NumerPelnyObciety(DocInf.Cells("do_NumerWZ").Value.ToString, Adr_K0.NIP.ToString, Adr_k1.NIP.ToString)
             ' A stored daily number is used only when positive; otherwise -1 is kept and later
             ' written to the log as is.
             NumerAWDnia = If(Not IsDBNull(DocInf.Cells("do_NumerAWDnia").Value) AndAlso DocInf.Cells("do_NumerAWDnia").Value > 0, DocInf.Cells("do_NumerAWDnia").Value, -1)

@@ -143,7 +143,7 @@ Partial Public Class Form1
         ' A WZ date from the grid is used only when it is after 1990. Otherwise the document's
         ' warehouse date is used.
         Data_magazyn = If(Not IsDBNull(DocInf.Cells("do_DataWZ").Value) AndAlso DocInf.Cells("do_DataWZ").Value > #1/1/1990#, DocInf.Cells("do_DataWZ").Value, oDoc.DataMagazynowa)
-        NrAwi = NumerPelnyObciety(DocInf.Cells("do_NumerWZ").Value, pod_op.NIP.ToString, pod_dos.NIP.ToString)
+        NrAwi = NumerPelnyObciety(DocInf.Cells("do_NumerWZ").Value.ToString, pod_op.NIP.ToString, pod_dos.NIP.ToString)
 
         Try
             If pod_dos.AdresDostawy Then
@@ -406,6 +406,7 @@ Partial Public Class Form1
 
                         kod = ""
 
+                        If Not towar Is Nothing Then towar.Zamknij() : Marshal.ReleaseComObject(towar) : towar = Nothing
                         If pozycja_korekty.UslugaJednorazowa = False AndAlso Not IsDBNull(pozycja_korekty.TowarId) Then
                             towar = OSF.TwManager.WczytajTowar(pozycja_korekty.TowarId)
                             kod = obetnij(towar.KodyKreskowe.Podstawowy, 14)
@@ -711,6 +712,7 @@ Partial Public Class Form1
                             nr_pozycji = nr_pozycji + 1
                             kod = ""
 
+                            If Not towar Is Nothing Then towar.Zamknij() : Marshal.ReleaseComObject(towar) : towar = Nothing
                             If pozycja_korekty.UslugaJednorazowa = False AndAlso Not IsDBNull(pozycja_korekty.TowarId) Then
                                 towar = OSF.TwManager.WczytajTowar(pozycja_korekty.TowarId)
                                 kod = obetnij(towar.KodyKreskowe.Podstawowy, 14)
@@ -898,6 +900,7 @@ Partial Public Class Form1
                         Exit For
                     End If
 
+                    If Not towar Is Nothing Then towar.Zamknij() : Marshal.ReleaseComObject(towar) : towar = Nothing
                     If pozycja.UslugaJednorazowa = False AndAlso Not IsDBNull(pozycja.TowarId) Then
                         towar = OSF.TwManager.WczytajTowar(pozycja.TowarId)
                         kod = obetnij(towar.KodyKreskowe.Podstawowy, 14)
@@ -1407,6 +1410,12 @@ Partial Public Class Form1
             blad("Błąd zapisu dokumentu/pozycji faktury do późniejszego wykorzystania", ex, Nothing, Nothing)
         End Try
 
+        If pod_op.Identyfikator <> pod_dos.Identyfikator Then
+            pod_dos.Zamknij()
+            Marshal.ReleaseComObject(pod_dos)
+        End If
+        pod_op.Zamknij()
+        Marshal.ReleaseComObject(pod_op)
         ' The function returns False on any failure up to and including the file write, and True
         ' once the file exists, whatever the logging result.
         Return zapisanoPlik

@@ -78,6 +78,7 @@ Partial Public Class Form1
                 ' In demo mode only the first position is exported.
                 If Demo = True And poz > 1 Then Exit For
 
+                If tw IsNot Nothing Then tw.Zamknij() : Marshal.ReleaseComObject(tw) : tw = Nothing
                 If (tw_pozycja.UslugaJednorazowa = False) AndAlso (IsDBNull(tw_pozycja.TowarId) = False) Then
                     tw = OSF.TwManager.WczytajTowar(tw_pozycja.TowarId)
                     ' The barcode is cut to 13 characters. For one-off services or positions

@@ -248,6 +248,7 @@ Partial Public Class Form1
                 ' line.
                 If Demo And lnPoz > 1 Then Exit For
 
+                If Not towar Is Nothing Then towar.Zamknij() : Marshal.ReleaseComObject(towar) : towar = Nothing
                 ' Only stock items with a TowarId are loaded. One-off lines get an empty EAN.
                 If Not pozZam.UslugaJednorazowa AndAlso Not IsDBNull(pozZam.TowarId) Then
                     towar = OSF.TwManager.WczytajTowar(pozZam.TowarId)
@@ -376,6 +377,10 @@ Partial Public Class Form1
             export_path = Me.export_xml_ZD
         End Try
 
+        If Not IsNothing(kontra) Then
+            kontra.Zamknij()
+            Marshal.ReleaseComObject(kontra)
+        End If
         Dim plik As String, plik2 As String
         Try
             'zapis xml

@@ -32,6 +32,7 @@ Partial Public Class Form1
 
         Catch ex As Exception
             blad("Błąd otwarcia pliku ZIP", ex, Nothing, Nothing)
+            s.Close()
             Exit Sub
         End Try
 
@@ -52,6 +53,11 @@ Partial Public Class Form1
                 fos.Close()
             Catch ex As Exception
                 blad("Błąd wypakowania pliku zip", ex, Nothing, Nothing)
+                If fos IsNot Nothing Then fos.Close()
+                Try
+                    If tempFile IsNot Nothing Then System.IO.File.Delete(tempFile)
+                Catch
+                End Try
                 Exit While
             End Try
 
@@ -74,6 +80,7 @@ Partial Public Class Form1
             nextEntry = s.GetNextEntry
 
         End While
+        s.Close()
 
     End Sub
 
@@ -351,6 +358,7 @@ Partial Public Class Form1
             ' A line whose product is not found is left out and adds nothing to the net value.
             If Not String.IsNullOrEmpty(twrkod) Then
                 If OSF.TwManager.Istnieje(twrkod) Then
+                    If twr IsNot Nothing Then twr.Zamknij() : Marshal.ReleaseComObject(twr)
                     twr = OSF.TwManager.Wczytaj(twrkod)
                     pozycja = DTpozycje.NewRow
                     pozycja.Item("ob_doid") = iddok
