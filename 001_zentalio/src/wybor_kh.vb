@@ -67,6 +67,10 @@ Public Class wybor_kh
             ZnalezionyKhId = KhId_Wybranego
             ZnalezionyKhNazwa = tx_GTnazwa.Text
             ZnalezionyKhSymbol = oKh
+        Else
+            ZnalezionyKhId = -1
+            ZnalezionyKhNazwa = ""
+            ZnalezionyKhSymbol = ""
         End If
         lb_zatwierdz.Visible = True
         Application.DoEvents()

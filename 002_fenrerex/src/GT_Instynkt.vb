@@ -6,7 +6,8 @@ Namespace fenrerex
     ''' GT_KhInstynkt and GT_TwInstynkt). Typing shows a list of matching records under (or above)
     ''' the text box; Up/Down move in it. The first Enter takes the highlighted record: its name goes
     ''' into the text box, its symbol into the label, and the preliminary choice is reported
-    ''' (PoWyborzeWstepnym). The next Enter, with the text unchanged, confirms it (PoWyborze).
+    ''' (PoWyborzeWstepnym). The next Enter, with the text unchanged, confirms it (PoWyborze). An Enter
+    ''' on a text that matches nothing reports that no record is chosen (PoWyborzeWstepnym, id -1).
     ''' F2 adds a new record through the ERP API object given to InitSfera (prefilled with the data of
     ''' the derived class), or asks the caller for a symbol (PoF2Lista) when the derived class says so.
     ''' </summary>
@@ -254,6 +255,7 @@ Namespace fenrerex
                         PoWyborze(WybranySymbol, WybranyId)
                     Else
                         Szukaj()
+                        If Not ListaWidoczna Then PoWyborzeWstepnym("", -1)
                     End If
                 Case Keys.F2
                     e.Handled = True
