@@ -316,6 +316,16 @@ Public Class DialogiTests
             Assert.Equal(New Date(2026, 2, 3), CDate(wiersz("do_DataWZ")).Date)
             Assert.Equal(1, CInt(wiersz("do_NumerAWDnia")))
             Assert.Equal("INVOTAX", wiersz("do_PowodZwrotu"))
+
+            ' A number typed by hand, then the date changed and the edit cancelled: the saved number comes back.
+            Dim nrWZ = CType(p.Pole("tx_DodWZNR"), TextBox)
+            p.Kliknij("bt_DodatkoweEdytuj")
+            nrWZ.Text = "WZ/7/2026"
+            p.Kliknij("bt_DodatkoweEdytuj")      ' Zapisz
+            p.Kliknij("bt_DodatkoweEdytuj")
+            CType(p.Pole("dt_DodWZDt"), DateTimePicker).Value = New Date(2026, 2, 4)
+            p.Kliknij("bt_DodatkoweAnuluj")
+            Assert.Equal("WZ/7/2026", nrWZ.Text)
         End Using
     End Sub
 #End Region
@@ -435,6 +445,38 @@ Public Class DialogiTests
             End Using
             Assert.Empty(u.Okna)
             Assert.Equal("CUKIER-1KG", symbol)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A product taken with Enter, then a name no product has entered: OK confirms nothing and the
+    ''' picker, cancelled, gives no product.
+    ''' </summary>
+    <Fact>
+    Public Sub WyborTowaru_NazwaBezTowaruPoWybranymNieZatwierdzaWybranego()
+        Using p = ProgramStart.Uruchom()
+            Dim k1 = Konf(p, "konf")
+            k1.VInt3 = 1 : k1.VInt1 = 2
+            Dim podpowiedz As String = Nothing
+            Dim u As New Uzytkownik
+            u.Wybory("wybor_tw") = Sub(f)
+                                       Dim tx = Kontrolka(Of TextBox)(f, "tx_GTNazwa")
+                                       tx.Text = "cukier"
+                                       Klawisz(tx, Keys.Enter)
+                                       tx.Text = "brak takiego"
+                                       Klawisz(tx, Keys.Enter)
+                                       Nacisnij(Kontrolka(Of Button)(f, "bt_ok"))
+                                       podpowiedz = TekstPodpowiedzi(f)
+                                       If podpowiedz IsNot Nothing Then Nacisnij(Kontrolka(Of Button)(f, "bt_anuluj"))
+                                   End Sub
+            Dim symbol As Object
+            Using New Odpowiadacz(AddressOf u.Odpowiedz)
+                symbol = Znajdz(p, "K-7777")
+            End Using
+            u.Sprawdz()
+            Assert.Equal("Nie ma takiego towaru", podpowiedz)
+            Assert.Equal("", symbol)
+            Assert.True(IsDBNull(Wartosc(p.Baza, "SELECT tw_Pole1 FROM dbo.tw__Towar WHERE tw_Id=3")))
         End Using
     End Sub
 #End Region
