@@ -3,7 +3,7 @@ Imports System.Xml
 Imports fenrerex
 
 ''' <summary>
-''' Issue 8, jobs J10-J14: the program's dialogs reached from the main window as a user reaches
+''' The program's dialogs reached from the main window as a user reaches
 ''' them: the configuration (menu Konfiguracja), the customer's EDI parameters (menu and F5 on a
 ''' grid row), the custom fields (fm_ZalozPolaWlasne), the extra-data panel under the grid, the
 ''' line numbers of an order (fm_DokLpZam) and the pickers wybor_kh / wybor_tw. The results are read
@@ -15,7 +15,7 @@ Imports fenrerex
 ''' </summary>
 Public Class DialogiTests
 
-#Region "J10 Configuration"
+#Region "Configuration"
     <Fact>
     Public Sub Konfiguracja_KatalogIOpcjaZapisaneIWczytaneWNowymOknie()
         Using p = ProgramStart.Uruchom()
@@ -135,7 +135,7 @@ Public Class DialogiTests
     End Sub
 #End Region
 
-#Region "J11 Customer EDI parameters"
+#Region "Customer EDI parameters"
     <Fact>
     Public Sub ParametryKontrahenta_F5ZapisujeGlnOdbiorcyWJegoPoluWlasnym()
         Using p = ProgramStart.Uruchom()
@@ -207,7 +207,7 @@ Public Class DialogiTests
     End Sub
 #End Region
 
-#Region "J12 Custom fields"
+#Region "Custom fields"
     ''' <summary>
     ''' The first start (the licence not yet read) makes the customer feature and leaves the
     ''' extended fields; the menu "Utwórz pola automatyczne" in the configuration, in the demo,
@@ -249,7 +249,7 @@ Public Class DialogiTests
     End Sub
 #End Region
 
-#Region "J13 Extra-data panel"
+#Region "Extra-data panel"
     <Fact>
     Public Sub DaneDodatkowe_NumerZamowieniaZapisanyWWierszu()
         Using p = ProgramStart.Uruchom()
@@ -330,7 +330,7 @@ Public Class DialogiTests
     End Sub
 #End Region
 
-#Region "J14 Line numbers of an order, pickers"
+#Region "Line numbers of an order, pickers"
     ''' <summary>
     ''' A document for a Sollemex customer (EDI version 3) whose lines match no line of the
     ''' customer's order: fm_DokLpZam shows both, the user gives each line the order's line number

@@ -4,7 +4,7 @@ Imports System.Xml
 Imports fenrerex
 
 ''' <summary>
-''' Issue 10, jobs J4, J5, J15: sales invoices and corrections written from the main window as a
+''' Sales invoices and corrections written from the main window as a
 ''' user does it (the mode button, bt_dodaj with the document picker, bt_generuj), the written file
 ''' read back; the grid keys F3/F4/F5. The sample documents: FS 1/2026 (id 3, payer 1 SIEC-MARKET,
 ''' recipient 2 MARKET-KRK), FS 2/2026 (id 5, customer 3 DELTA), KFS 1/2026 (id 6, corrects FS

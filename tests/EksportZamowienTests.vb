@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 Imports fenrerex
 
 ''' <summary>
-''' Issue 10, jobs J3, J6, J7: order confirmations (XML or EDIFACT ORDRSP), despatch advices and
+''' Order confirmations (XML or EDIFACT ORDRSP), despatch advices and
 ''' supplier orders, written from the main window as a user does it: the mode button, bt_dodaj
 ''' with the document picker, bt_generuj; then the written file is read back, with the flag,
 ''' category and log rows the export leaves in the database. The program runs as the unlicensed

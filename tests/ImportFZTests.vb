@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports fenrerex.Wspolne_RALSAZA
 
 ''' <summary>
-''' Issue 9, jobs J8 and J9: purchase invoices in (RB_FZ_IN) and purchase corrections in
+''' Purchase invoices in (RB_FZ_IN) and purchase corrections in
 ''' (RB_KFZ_IN). Document-Invoice files in the FZ folder, picked with "Dodaj" as the user picks
 ''' them, are listed in the grid with their supplier and lines (DodajFZ_XML, Form1.6.vb); Generuj
 ''' makes FZ documents (GenFZGT_Sfera, Form1.31.vb) or KFZ documents against the corrected invoice

@@ -3,7 +3,7 @@ Imports fenrerex.Wspolne_RALSAZA
 Imports ICSharpCode.SharpZipLib.Zip
 
 ''' <summary>
-''' Issue 9, job J2: orders in (RB_ZK_IN). Order files in the orders folder (XML Document-Order,
+''' Orders in (RB_ZK_IN). Order files in the orders folder (XML Document-Order,
 ''' EDIFACT ORDERS, a .zip holding them) picked with "Dodaj" as the user picks them, listed in the
 ''' grid with their customer and lines matched by GLN/EAN, then Generuj makes ZK documents in the
 ''' ERP stand-in, writes the log and deletes or archives the files; and the batch button. The

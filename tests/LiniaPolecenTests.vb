@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports System.Xml
 
 ''' <summary>
-''' Issue 11 part 3, job J17: the program started by the plug-in with a command-line mode. The ERP
+''' The program started by the plug-in with a command-line mode. The ERP
 ''' host's stand-in (stubs/Host) presses a plug-in button on a database the program was set up on
 ''' (its first start, ProgramStart, as a user does once by hand); the plug-in starts the real
 ''' zentalio.exe next to norvoRo.dll, which runs the mode unattended in its log window, waits for

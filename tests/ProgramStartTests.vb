@@ -1,4 +1,4 @@
-''' <summary>Issue 7: the program starts, as a user starts it, to its main window on the stand-ins.</summary>
+''' <summary>The program starts, as a user starts it, to its main window on the stand-ins.</summary>
 Public Class ProgramStartTests
 
     Private Shared Function Konfiguracja(baza As String, rekord As Integer, kolumna As String) As Object

@@ -239,7 +239,7 @@ uzupelnijdane:
                     End If
                     WierszDT("do_DataDostawy") = DataAcceptacjiProduk
                     WierszDT("do_DataWZ") = DataAcceptacjiProduk
-                    '0016379: Modyfikacja numeru dokumentu dostawcy (Zmiana nazwy faktury lub usunięcie oryginału z numeru)
+                    'Modyfikacja numeru dokumentu dostawcy (Zmiana nazwy faktury lub usunięcie oryginału z numeru)
                     numerMagazynu = kontr.NIP.ToString.Replace("-", "").Replace(" ", "").Replace("PL", "")
                     If Not (IsDBNull(Dok.OdbiorcaId)) AndAlso Not (Dok.OdbiorcaId Is Nothing) Then
                         ' If the recipient NIP cannot be read, NIPODB is reset to an empty string
