@@ -17,9 +17,9 @@ if [ -z "${DISPLAY:-}" ]; then
   exit 1
 fi
 
-exe=001_zentalio/src/bin/Debug/net48/zentalio.exe
-if [ ! -f "$exe" ] || [ -n "$(find 001_zentalio/src 002_fenrerex stubs/InsERT -path '*/bin' -prune -o -path '*/obj' -prune -o \( -name '*.vb' -o -name '*.cs' -o -name '*.resx' -o -name '*proj' \) -newer "$exe" -print | head -1)" ]; then
-  dotnet build 001_zentalio/src/zentalio.vbproj -nologo -v q
+exe=zentalio/src/bin/Debug/net48/zentalio.exe
+if [ ! -f "$exe" ] || [ -n "$(find zentalio/src fenrerex stubs/InsERT -path '*/bin' -prune -o -path '*/obj' -prune -o \( -name '*.vb' -o -name '*.cs' -o -name '*.resx' -o -name '*proj' \) -newer "$exe" -print | head -1)" ]; then
+  dotnet build zentalio/src/zentalio.vbproj -nologo -v q
 fi
 
 export STANDIN_SQL_DATA=${STANDIN_SQL_DATA:-${XDG_DATA_HOME:-$HOME/.local/share}/zentalio/sqlserver}

@@ -6,8 +6,8 @@
 -- (INT, SMALLINT, TINYINT, BIT, MONEY, DECIMAL(p,s), DATETIME, VARCHAR(n) ...) so that
 -- the stand-in reports proper SQL Server types to its clients.
 --
--- It holds the ERP tables, columns and views that the program (001_zentalio), the plug-in
--- (003_norvoRo), the library (002_fenrerex) and the ERP API stand-in (stubs/InsERT) read
+-- It holds the ERP tables, columns and views that the program (zentalio), the plug-in
+-- (norvoRo), the library (fenrerex) and the ERP API stand-in (stubs/InsERT) read
 -- or write, with a small set of sample data. The tables of the program itself (ralsaza_*) are
 -- not here: the program creates them.
 --
