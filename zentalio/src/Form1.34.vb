@@ -179,7 +179,7 @@ Partial Public Class Form1
 
             ' Without a current row or cell, edit mode is not entered and the user only gets a
             ' tooltip.
-            If DGVdane.CurrentRow Is Nothing Then GoTo BladPakYszDokObcby
+            If DGVdane.CurrentRow Is Nothing Then GoTo BrakWybranegoDokumentu
             If DGVdane.CurrentCellAddress.X >= 0 Then
                 If DGVdane.CurrentCellAddress.Y >= 0 Then
                     ' These copies are the snapshot that bt_DodatkoweAnuluj_Click restores. They
@@ -200,7 +200,7 @@ Partial Public Class Form1
                     Exit Sub
                 End If
             End If
-BladPakYszDokObcby:
+BrakWybranegoDokumentu:
             TipShowUni(bt_DodatkoweEdytuj, Me.ToolTip1, "Wybierz dokument", True, 1.5D)
         End If
     End Sub
