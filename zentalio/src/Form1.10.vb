@@ -429,14 +429,6 @@ uzupelnijdane:
                 kontr = Nothing
             End If
         Next
-        If Not (Dok Is Nothing) Then
-            Dok.Zamknij()
-            Marshal.ReleaseComObject(Dok)
-        End If
-        If Not (kontr Is Nothing) Then
-            kontr.Zamknij()
-            Marshal.ReleaseComObject(kontr)
-        End If
         ' zrob_kolory runs after all rows are added, so new rows get their colours in one pass.
         zrob_kolory()
         dt2picker = True

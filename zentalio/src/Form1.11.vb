@@ -579,14 +579,6 @@ Partial Public Class Form1
             End If
         Next
 
-        If SuDok IsNot Nothing Then
-            SuDok.Zamknij()
-            Marshal.ReleaseComObject(SuDok)
-        End If
-        If kons IsNot Nothing Then
-            kons.Zamknij()
-            Marshal.ReleaseComObject(kons)
-        End If
         zrob_kolory()
         dt2picker = True
         PGbar.Value = 0

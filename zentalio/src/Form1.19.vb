@@ -163,7 +163,7 @@ gr1:
 			Dnav = oDoc.DataMagazynowa
 		End If
 
-		wnr_Wydania = NumerPelnyObciety(If(IsDBNull(DocInf.Cells("do_NumerWZ").Value), "", CStr(DocInf.Cells("do_NumerWZ").Value)), oKh.NIP.ToString, odbiorca.NIP.ToString)
+		wnr_Wydania = NumerPelnyObciety(DocInf.Cells("do_NumerWZ").Value.ToString, oKh.NIP.ToString, odbiorca.NIP.ToString)
 		ns = oDoc.NumerPelny
 		' When the own NIP is on the KlientNIPFSKFSMyslnikShlash list, slashes in the number
 		' become hyphens. ns feeds both InvoiceNumber and the file name at 963, so both change
@@ -1160,21 +1160,12 @@ gr1:
 		Catch ex As Exception
 			blad("Błąd zapisu dokumentu/pozycji faktury do późniejszego wykorzystania", ex, Nothing, Nothing)
 		End Try
-		If oKh.Identyfikator = odbiorca.Identyfikator Then
-			If Not oKh Is Nothing Then
-				oKh.Zamknij()
-				Marshal.ReleaseComObject(oKh)
-			End If
-		Else
-			If Not oKh Is Nothing Then
-				oKh.Zamknij()
-				Marshal.ReleaseComObject(oKh)
-			End If
-			If Not odbiorca Is Nothing Then
-				odbiorca.Zamknij()
-				Marshal.ReleaseComObject(odbiorca)
-			End If
+		If oKh.Identyfikator <> odbiorca.Identyfikator Then
+			odbiorca.Zamknij()
+			Marshal.ReleaseComObject(odbiorca)
 		End If
+		oKh.Zamknij()
+		Marshal.ReleaseComObject(oKh)
 		fs_xml_edixml = XML_FS_Zap_
 	End Function
 

@@ -583,21 +583,12 @@ Partial Public Class Form1
             blad("Błąd zapisu dokumentu/pozycji faktury do późniejszego wykorzystania", ex, Nothing, Nothing)
         End Try
 
-        If oKh_Potw.Identyfikator = oKh_Zamaw.Identyfikator Then
-            If oKh_Potw IsNot Nothing Then
-                oKh_Potw.Zamknij()
-                Marshal.ReleaseComObject(oKh_Potw)
-            End If
-        Else
-            If oKh_Potw IsNot Nothing Then
-                oKh_Potw.Zamknij()
-                Marshal.ReleaseComObject(oKh_Potw)
-            End If
-            If oKh_Zamaw IsNot Nothing Then
-                oKh_Zamaw.Zamknij()
-                Marshal.ReleaseComObject(oKh_Zamaw)
-            End If
+        If oKh_Potw.Identyfikator <> oKh_Zamaw.Identyfikator Then
+            oKh_Zamaw.Zamknij()
+            Marshal.ReleaseComObject(oKh_Zamaw)
         End If
+        oKh_Potw.Zamknij()
+        Marshal.ReleaseComObject(oKh_Potw)
 
         Return tmpWarunekEksportuDodOpisowych
 
