@@ -347,7 +347,7 @@ Public Class DialogiTests
                 Wykonaj(c, "INSERT INTO " & log & " (glg_PrgId, glg_Rodzaj, glg_DokId, glg_Status, glg_KhId, glg_Info, glg_iParam1, glg_iParam2, glg_iParam3, glg_sParam2, glg_DateTime) VALUES (4, 116, 1, 0, 1, '', 0, 0, 0, 'ZAM/0017/2026', '20260112')")
                 Dim idZam = CInt(Wartosc(p.Baza, "SELECT glg_Id FROM " & log & " WHERE glg_Rodzaj=116"))
                 For Each lp In {1, 2}
-                    Wykonaj(c, "INSERT INTO " & log & " (glg_PrgId, glg_Rodzaj, glg_DokId, glg_Status, glg_KhId, glg_Info, glg_iParam1, glg_iParam2, glg_iParam3, glg_sParam1, glg_sParam2) VALUES (4, 216, " & idZam & ", " & (10 + lp) & ", " & lp & ", 'Pozycja " & lp & "', " & (4 + lp) & ", 10000, " & lp & ", 'PCE', 'szt')")
+                    Wykonaj(c, "INSERT INTO " & log & " (glg_PrgId, glg_Rodzaj, glg_DokId, glg_Status, glg_KhId, glg_Info, glg_iParam1, glg_iParam2, glg_iParam3, glg_sParam1, glg_sParam2) VALUES (4, 216, " & idZam & ", " & (10 + lp) & ", " & lp & ", 'Pozycja " & lp & "', " & (4 + lp) & ", 12500, " & lp & ", 'PCE', 'szt')")
                 Next
             End Using
 
@@ -357,7 +357,7 @@ Public Class DialogiTests
             u.Wybory("fm_DokLpZam") = Sub(f)
                                           Dim dok = Kontrolka(Of DataGridView)(f, "dgvDok")
                                           Dim ediGrid = Kontrolka(Of DataGridView)(f, "dgvDokEDI")
-                                          edi = String.Join(",", ediGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("glg_KhId").Value & ":" & r.Cells("glg_sParam1").Value))
+                                          edi = String.Join(",", ediGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("glg_KhId").Value & ":" & r.Cells("glg_sParam1").Value & ":" & CDec(r.Cells("IloscM").Value).ToString("0.00", Globalization.CultureInfo.InvariantCulture)))
                                           dok.Rows(0).Cells("glg_KhId").Value = 2
                                           Nacisnij(Kontrolka(Of Button)(f, "bt_ok"))     ' the second line has no number yet
                                           zamkniety.Add(f.Visible)
@@ -370,7 +370,7 @@ Public Class DialogiTests
             End Using
             u.Sprawdz()
             Assert.True(wynik IsNot Nothing, String.Join(" | ", u.Okna))
-            Assert.Equal("1:PCE,2:PCE", edi)
+            Assert.Equal("1:PCE:1.25,2:PCE:1.25", edi)     ' the order's quantities, 1.25 each
             Assert.Equal({True}, zamkniety)
             Dim mapa = CType(wynik.GetType().GetField("DTDaneMapowaniaDok").GetValue(wynik), DataTable)
             Assert.Equal({"1:2:PCE:12:3", "2:1:PCE:11:3"}, mapa.Rows.Cast(Of DataRow).Select(Function(r) r("glg_iParam3") & ":" & r("glg_KhId") & ":" & r("glg_sParam1") & ":" & r("glg_Status") & ":" & r("glg_PrgId")))

@@ -88,6 +88,7 @@ Public Class EksportFakturTests
             Assert.Contains("DTM+137:20260115:102", seg)
             Assert.Contains("PAI+1:14:42", seg)           ' credit: payment to a bank account
             Assert.Contains("RFF+DQ:FS 1/2026", seg)
+            Assert.Equal("DTM+171:20260112:102", seg(seg.IndexOf("RFF+ON:ZAM/0017/2026") + 1))
             Assert.Contains("NAD+BY+5901234000017::9++Sieć Market Sp. z o.o.+Handlowa 10+Warszawa++02-001+PL", seg)
             Assert.Contains("NAD+DP+5901234000024::9++Sieć Market Sp. z o.o. Sklep nr 12:Kraków+Długa 12/3+Kraków++31-147+PL", seg)
             Assert.Contains("NAD+SU+5909999000013::9++Hurtownia Spożywcza Przykład Sp. z:o.o.+ul. Magazynowa 5+Poznań++61-001+PL", seg)
@@ -304,6 +305,47 @@ Public Class EksportFakturTests
                 Assert.Equal(t(0) & " 2", t(0) & " " & (Directory.GetFiles(Path.Combine(p.Katalog, "FS")).Length - przed).ToString)
                 Assert.Single(CType(p.Pole("DTdokumenty"), DataTable).Select())
             Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Run with a log window (as the plug-in's button runs it): an invoice without its order
+    ''' number is logged as lacking data, the complete one after it is not, and nothing is written.
+    ''' </summary>
+    <Fact>
+    Public Sub LogBrakuDanychTylkoDlaNiepelnegoDokumentu()
+        Using p = ProgramStart.Uruchom()
+            p.Kliknij("RB_FS_OUT")
+            Dodaj(p, "FS 1/2026", "FS 2/2026")
+            Dim dgv = CType(p.Pole("DGVdane"), DataGridView)
+            Dim pierwszy = dgv.Rows(0).Cells("do_NrOryg").Value, drugi = dgv.Rows(1).Cells("do_NrOryg").Value
+            dgv.Rows(0).Cells("do_NrZam").Value = ""
+            Dim log As New LogResult
+            Using o As New Odpowiadacz(Function(f) OdpowiedzNaLiscie(f, Nothing))
+                Assert.False(CBool(Metoda("GenFS_INVOICE_File").Invoke(p.Form1, {log})))
+            End Using
+            Dim tekst = log.Controls.OfType(Of TextBox)().Single().Text
+            Assert.Contains(pierwszy & " ===> BŁAD: BRAK WSZYSTKICH WYMAGANYCH DANYCH", tekst)
+            Assert.DoesNotContain(drugi & " ===> BŁAD", tekst)
+            Assert.Empty(Directory.GetFiles(Path.Combine(p.Katalog, "FS")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The second invoice of the list is gone from the ERP when Generuj reaches it: the run stops
+    ''' there, and the first one, already written, leaves the list.
+    ''' </summary>
+    <Fact>
+    Public Sub DokumentUsunietyPrzedEksportemZatrzymujeAWyslanyZnikaZListy()
+        Using p = ProgramStart.Uruchom()
+            p.Kliknij("RB_FS_OUT")
+            Dodaj(p, "FS 1/2026", "FS 2/2026")
+            Dim dgv = CType(p.Pole("DGVdane"), DataGridView)
+            Dim drugi = dgv.Rows(1).Cells("do_NrOryg").Value
+            Wartosc(p.Baza, "DELETE FROM dok__Dokument WHERE dok_Id=" & dgv.Rows(1).Cells("do_id_org").Value)
+            Assert.Contains(Generuj(p), Function(t) t.Contains("Błąd wczytania dokumentu"))
+            Assert.Single(Directory.GetFiles(Path.Combine(p.Katalog, "FS")))
+            Assert.Equal(drugi, CType(p.Pole("DTdokumenty"), DataTable).Select().Single()("do_NrOryg"))
         End Using
     End Sub
 

@@ -164,6 +164,30 @@ Public Class EksportZamowienTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Order numbers taken from the lines (konf2.VBool5) and a WZ whose invoice has no order: each
+    ''' line of the advice names the order its description holds, with that order's date.
+    ''' </summary>
+    <Fact>
+    Public Sub AwizoZNumeremZamowieniaZOpisuPozycjiMaDateTegoZamowienia()
+        Using p = ProgramStart.Uruchom()
+            Konf(p, "konf2").VBool5 = True
+            Wartosc(p.Baza, "UPDATE dok__Dokument SET dok_DoDokId=NULL WHERE dok_Id=3")
+            Wartosc(p.Baza, "UPDATE dok_Pozycja SET ob_Opis='ZAM/0017/2026' WHERE ob_DokId=4")
+            p.Kliknij("RB_AW_Wysylka")
+            p.Kliknij("RB_Awizo_WZ")
+            Dodaj(p, "WZ 1/2026")
+            Assert.Equal("", Dokumenty(p).Rows(0)("do_NrZam").ToString)
+            Generuj(p)
+
+            Dim x As New XmlDocument
+            x.Load(Assert.Single(Directory.GetFiles(Path.Combine(p.Katalog, "AW"))))
+            Dim zamowienie = x.SelectSingleNode("//Packing-Sequence/Line/Line-Order")
+            Assert.Equal("ZAM/0017/2026", zamowienie("BuyerOrderNumber").InnerText)
+            Assert.Equal("2026-01-12", zamowienie("BuyerOrderDate").InnerText)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ZamowienieDoDostawcyZFlagaIKategoria()
         Using p = ProgramStart.Uruchom()

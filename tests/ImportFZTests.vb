@@ -45,7 +45,7 @@ Public Class ImportFZTests
     ''' A correction (function code C) of the supplier's invoice FV/0042/2026 (2026-01-09):
     ''' coffee at 30.00, quantity 100 before and <paramref name="ilosc"/> after, 23%.
     ''' </summary>
-    Private Shared Function KorektaXml(numer As String, ean As String, ilosc As Integer) As String
+    Private Shared Function KorektaXml(numer As String, ean As String, ilosc As Integer, Optional gln As String = GlnAlfa) As String
         Dim nPo = ilosc * 30D, nPrzed = 3000D
         Dim t = Function(d As Decimal) d.ToString("0.00", CultureInfo.InvariantCulture)
         Return "<?xml version=""1.0"" encoding=""UTF-8""?>" &
@@ -53,7 +53,7 @@ Public Class ImportFZTests
             "<InvoiceCurrency>PLN</InvoiceCurrency><InvoicePaymentType>42</InvoicePaymentType><DocumentFunctionCode>C</DocumentFunctionCode>" &
             "<CorrectionReason>Zwrot towaru</CorrectionReason><Remarks>Zwrot</Remarks>" &
             "<Reference><InvoiceReferenceNumber>FV/0042/2026</InvoiceReferenceNumber><InvoiceReferenceDate>2026-01-09</InvoiceReferenceDate></Reference></Invoice-Header>" &
-            "<Invoice-Parties><Buyer><ILN>5909999000013</ILN></Buyer><Seller><ILN>" & GlnAlfa & "</ILN><Name>Alfa</Name></Seller></Invoice-Parties>" &
+            "<Invoice-Parties><Buyer><ILN>5909999000013</ILN></Buyer><Seller><ILN>" & gln & "</ILN><Name>Alfa</Name></Seller></Invoice-Parties>" &
             "<Invoice-Lines><Line><Line-Item><LineNumber>1</LineNumber><EAN>" & ean & "</EAN><ItemDescription>Kawa</ItemDescription>" &
             "<InvoiceQuantity>" & ilosc & "</InvoiceQuantity><UnitOfMeasure>szt</UnitOfMeasure><InvoiceUnitNetPrice>30.00</InvoiceUnitNetPrice><TaxRate>23</TaxRate><TaxCategoryCode>S</TaxCategoryCode>" &
             "<PreviousInvoiceQuantity>100</PreviousInvoiceQuantity><PreviousInvoiceUnitNetPrice>30.00</PreviousInvoiceUnitNetPrice><PreviousTaxRate>23</PreviousTaxRate><PreviousTaxCategoryCode>S</PreviousTaxCategoryCode>" &
@@ -182,6 +182,29 @@ Public Class ImportFZTests
                          Dok(p, 5, Kor, "GROUP_CONCAT(V.dv_WartNetto || '/' || V.dv_WartVat || '/' || V.dv_WartBrutto, ' ')", Vat & " AND V.dv_VatId=1"))
             Assert.Empty(Dokumenty(p).Rows)
             Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(p.Katalog, "FZ")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The second correction goes to the warehouse of its delivery place (WRO, GLN in the
+    ''' warehouse's description), and its product is gone when Generuj adds its line: the run stops
+    ''' there, the chosen warehouse is back, and the first correction, already saved, leaves the list.
+    ''' </summary>
+    <Fact>
+    Public Sub BladPozycjiDrugiejKorektyPrzywracaMagazynIZdejmujeZapisana()
+        Using pl As New KulturaPolska(), p = ProgramStart.Uruchom(), poziom As New PoziomLicencji(320)
+            Konf(p, "konf3").VInt4 = 0      ' warehouse GLN: the warehouse's description
+            p.Kliknij("RB_KFZ_IN")
+            Zapisz(p, "kor1.xml", KorektaXml("KOR/0007/2026", EanKawa, 90))
+            Zapisz(p, "kor2.xml", KorektaXml("KOR/0008/2026", EanHerbata, 80).Replace("<Remarks>", "<Delivery><DeliveryLocationNumber>5909999000129</DeliveryLocationNumber></Delivery><Remarks>"))
+            Dodaj(p, """kor1.xml"" ""kor2.xml""")
+            Wartosc(p.Baza, "DELETE FROM tw__Towar WHERE tw_Id=2")
+            Dim u = Kliknij(p, "bt_generuj")
+            Assert.Contains(u.Okna, Function(t) t.Contains("Magazyn Wrocław"))
+            Assert.Contains(u.Okna, Function(t) t.Contains("Błąd przenoszenia danych pozycji"))
+            Assert.Equal(1, CInt(p.Pole("OSF").MagazynId))
+            Assert.Equal(1, CInt(Dok(p, 5, "KOR/0007/2026", "COUNT(*)")))
+            Assert.Equal("KOR/0008/2026", Dokumenty(p).Select().Single()("do_NrOryg"))
         End Using
     End Sub
 

@@ -283,6 +283,46 @@ Public Class ImportZKTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EdifactZDwomaZamowieniamiWczytujeDrugiePoOdrzuconymPierwszym()
+        Using pl As New KulturaPolska(), p = ProgramStart.Uruchom()
+            ' One interchange, two orders: the first from a GLN nobody has (the user cancels the
+            ' customer picker), the second with payment terms of two components only (PAI+1:14).
+            Dim pierwsze = ZamowienieEdifact("ZAM/E/1").Replace("NAD+BY+" & GlnSiec, "NAD+BY+5901234000099")
+            Dim drugie = ZamowienieEdifact("ZAM/E/2", 15).Replace("UNH+1+", "UNH+2+").Replace("+1'UNZ+1+", "+2'UNZ+2+").Replace("LIN+1+", "PAI+1:14'LIN+1+")
+            File.WriteAllText(Path.Combine(p.Katalog, "ZK", "orders.edi"), pierwsze.Substring(0, pierwsze.IndexOf("UNZ")) & drugie.Substring(drugie.IndexOf("UNH")))
+            Dim u As New UzytkownikImportu
+            u.Wybory("wybor_kh") = Function(f)
+                                       ProgramStart.Kliknij(Przycisk(f, "Anuluj"))
+                                       Return True
+                                   End Function
+            Dodaj(p, "orders.edi", u)
+            Assert.Equal(2, u.Okna.Count)
+            Assert.Equal("ZAM/E/2", Dokumenty(p).Rows.Cast(Of DataRow).Single()("do_NrOryg"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The customer of the second order is gone when Generuj reaches it: the run stops there, and
+    ''' the first order, already saved, leaves the list with its lines.
+    ''' </summary>
+    <Fact>
+    Public Sub KlientUsunietyPrzedZapisemDrugiegoZamowienia()
+        Using pl As New KulturaPolska(), p = ProgramStart.Uruchom()
+            File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zam1.xml"), ZamowienieXml("ZAM/1/2026", "2026-03-02", GlnSiec, EanKawa, "2", "40.50"))
+            File.WriteAllText(Path.Combine(p.Katalog, "ZK", "zam2.xml"), ZamowienieXml("ZAM/2/2026", "2026-03-02", "5905555000015", EanHerbata, "1", "11.25"))
+            Dodaj(p, "zam1.xml")
+            Dodaj(p, "zam2.xml")
+            Wartosc(p.Baza, "DELETE FROM kh__Kontrahent WHERE kh_Id=3")
+            Dim u As New UzytkownikImportu
+            Kliknij(p, "bt_generuj", u)
+            Assert.Contains(u.Okna, Function(t) t.Contains("Zniknął kontrahent Zamawiający"))
+            Assert.Equal(1, CInt(ZK(p, "ZAM/1/2026", "P.ob_TowId")))
+            Assert.Equal("ZAM/2/2026", Dokumenty(p).Select().Single()("do_NrOryg"))
+            Assert.Equal(2, CInt(Pozycje(p).Rows.Cast(Of DataRow).Single()("ob_twid")))
+        End Using
+    End Sub
+
     <Theory>
     <InlineData(14, "UNZ+2+R1", "UNA:+.? ", "(UNZ) nie jest powiązany z komunikatem rozpoczęcia")>
     <InlineData(13, "UNZ+1+R1", "UNA:+.? ", "(UNT)")>

@@ -261,7 +261,7 @@ Partial Public Class Form1
             Select Case IdPola
                 Case 0 To 7
                     IdPola += 1
-                    ssql = ssql & IdPola.ToString & "=" & str2sqlQuot(Wartosc, False) & " WHERE kh_id=" & oKhId.ToString
+                    ssql = ssql & IdPola.ToString & "=" & val1 & " WHERE kh_id=" & oKhId.ToString
                 Case Is > 7
                     ssql = ""
                     If Not String.IsNullOrEmpty(PoleRozszerzone) Then

@@ -472,13 +472,13 @@ Partial Public Class Form1
                 Dim ZK_WystawionyOrg As Date
 
                 ' In the doc_KorektaNotyPrzeciw case, each line's Opis holds the original order
-                ' number, and its date is looked up. Whether the date is left empty still depends
-                ' on doc_ZamDt being before 2000.
+                ' number, and its date is looked up. That date is left empty when it is before
+                ' 2000.
                 If doc_KorektaNotyPrzeciw AndAlso Not IsDBNull(oPoz.Opis) AndAlso oPoz.Opis IsNot Nothing AndAlso Not String.IsNullOrEmpty(oPoz.Opis) Then
                     ZK_NrOrg = oPoz.Opis
                     ZK_WystawionyOrg = ZnajdzZKNrOryg(ZK_NrOrg, oDoc.DataWystawienia).DokDataWyst
                     elem_1z.AppendChild(xmlConfDoc.CreateElement("BuyerOrderNumber")).AppendChild(xmlConfDoc.CreateTextNode(If(czyLeadingHash, "", obetnij(ZK_NrOrg, 35))))
-                    elem_1z.AppendChild(xmlConfDoc.CreateElement("BuyerOrderDate")).AppendChild(xmlConfDoc.CreateTextNode(If(doc_ZamDt < New DateTime(2000, 1, 1), "", DateConv(ZK_WystawionyOrg))))
+                    elem_1z.AppendChild(xmlConfDoc.CreateElement("BuyerOrderDate")).AppendChild(xmlConfDoc.CreateTextNode(If(ZK_WystawionyOrg < New DateTime(2000, 1, 1), "", DateConv(ZK_WystawionyOrg))))
                 Else
                     elem_1z.AppendChild(xmlConfDoc.CreateElement("BuyerOrderNumber")).AppendChild(xmlConfDoc.CreateTextNode(If(czyLeadingHash, "", obetnij(doc_ZamNr, 35))))
                     elem_1z.AppendChild(xmlConfDoc.CreateElement("BuyerOrderDate")).AppendChild(xmlConfDoc.CreateTextNode(If(doc_ZamDt < New DateTime(2000, 1, 1), "", DateConv(doc_ZamDt))))

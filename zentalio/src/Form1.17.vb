@@ -293,7 +293,7 @@ Partial Public Class Form1
                 arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(doc_KorygowanyDt < #1/1/2000#, oDoc.DataWystawienia, doc_KorygowanyDt)) & ":102")
             End If
 
-            If FsZam AndAlso Not String.IsNullOrEmpty(doc_ZamNr) Then
+            If Not FsZam AndAlso Not String.IsNullOrEmpty(doc_ZamNr) Then
                 arkusz_FSEdi.Add("RFF+ON:" & If(NIPinc2, "", obetnijEF(doc_ZamNr, 35)))
                 arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(doc_ZamDt < #1/1/2000#, oDoc.DataWystawienia, doc_ZamDt)) & ":102")
             End If
@@ -630,15 +630,15 @@ Partial Public Class Form1
 
 
                         ' In FsZam mode, the line description is sent as the order number. The
-                        ' date still comes from doc_ZamDt, falling back to the issue date before
-                        ' 2000.
+                        ' date is that order's, looked up by its number, falling back to the issue
+                        ' date before 2000.
                         If FsZam AndAlso Not IsDBNull(pozycja_korekty.Opis) AndAlso pozycja_korekty.Opis IsNot Nothing AndAlso Not String.IsNullOrEmpty(pozycja_korekty.Opis) Then
 
                             tekst = pozycja_korekty.Opis
                             dSprData = ZnajdzZKNrOryg(tekst, oDoc.DataWystawienia).DokDataWyst
 
                             arkusz_FSEdi.Add("RFF+ON:" & If(NIPinc2, "", obetnijEF(tekst, 35)))
-                            arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(doc_ZamDt < #1/1/2000#, oDoc.DataWystawienia, doc_ZamDt)) & ":102")
+                            arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(dSprData < #1/1/2000#, oDoc.DataWystawienia, dSprData)) & ":102")
                         End If
 
                         If NIPWys_PL Then
@@ -863,7 +863,7 @@ Partial Public Class Form1
                                 dSprData = ZnajdzZKNrOryg(tekst, oDoc.DataWystawienia).DokDataWyst
 
                                 arkusz_FSEdi.Add("RFF+ON:" & If(NIPinc2, "", obetnijEF(tekst, 35)))
-                                arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(doc_ZamDt < #1/1/2000#, oDoc.DataWystawienia, doc_ZamDt)) & ":102")
+                                arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(dSprData < #1/1/2000#, oDoc.DataWystawienia, dSprData)) & ":102")
                             End If
 
                             koszt = pozycja_korekty.VatProcentPoKorekcie
@@ -1059,7 +1059,7 @@ Partial Public Class Form1
                         dSprData = ZnajdzZKNrOryg(tekst, oDoc.DataWystawienia).DokDataWyst
 
                         arkusz_FSEdi.Add("RFF+ON:" & If(NIPinc2, "", obetnijEF(tekst, 35)))
-                        arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(doc_ZamDt < #1/1/2000#, oDoc.DataWystawienia, doc_ZamDt)) & ":102")
+                        arkusz_FSEdi.Add("DTM+171:" & DateConvEdiF(If(dSprData < #1/1/2000#, oDoc.DataWystawienia, dSprData)) & ":102")
                     End If
 
                     koszt = pozycja.VatProcent

@@ -700,9 +700,9 @@ gr1:
 						Opi = oPozK.Opis
 						DataZamowienia = ZnajdzZKNrOryg(Opi, oDoc.DataWystawienia).DokDataWyst
 						elem4.AppendChild(Xdoc.CreateElement("BuyerOrderNumber")).AppendChild(Xdoc.CreateTextNode(If(coko_dop3 = True, "", obetnij(Opi, 35))))
-						' The order date is left empty whenever the document order date is before
-						' 2000. DataZamowienia is still looked up.
-						elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(If(doc_ZamDt < New Date(2000, 1, 1), "", DateConv(DataZamowienia))))
+						' The order date is that order's, looked up by its number, and is left
+						' empty when it is before 2000.
+						elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(If(DataZamowienia < New Date(2000, 1, 1), "", DateConv(DataZamowienia))))
 
 					End If
 					lp += 1
@@ -853,7 +853,7 @@ gr1:
 							Opi = oPoz.Opis
 							DataZamowienia = ZnajdzZKNrOryg(Opi, oDoc.DataWystawienia).DokDataWyst
 							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderNumber")).AppendChild(Xdoc.CreateTextNode(If(coko_dop3 = True, "", obetnij(Opi, 35))))
-							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(If(doc_ZamDt < New Date(2000, 1, 1), "", DateConv(DataZamowienia))))
+							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(If(DataZamowienia < New Date(2000, 1, 1), "", DateConv(DataZamowienia))))
 						Else
 							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderNumber")).AppendChild(Xdoc.CreateTextNode(obetnij(doc_ZamNr, 35)))
 							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(DateConv(doc_ZamDt)))
@@ -873,7 +873,7 @@ gr1:
 							Opi = oPoz.Opis
 							DataZamowienia = ZnajdzZKNrOryg(Opi, oDoc.DataWystawienia).DokDataWyst
 							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderNumber")).AppendChild(Xdoc.CreateTextNode(If(coko_dop3 = True, "", obetnij(Opi, 35))))
-							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(If(doc_ZamDt < New Date(2000, 1, 1), "", DateConv(DataZamowienia))))
+							elem4.AppendChild(Xdoc.CreateElement("BuyerOrderDate")).AppendChild(Xdoc.CreateTextNode(If(DataZamowienia < New Date(2000, 1, 1), "", DateConv(DataZamowienia))))
 						End If
 					End If
 					lp = lp + 1

@@ -68,7 +68,7 @@ Partial Public Class Form1
         End Select
 
 
-        'sprawdz czy nip jest zawarty w stringu z nipami glowymi (sferaGT) dla których NIE stosować prefiksu PL
+        'sprawdz czy nip jest zawarty w stringu z nipami glowymi (sferaGT) dla których stosować prefiks PL
 
         If NIPZawarty(konf.VStr7, kontra.NIP.ToString, "") Then
             NIP_NIEZALEZNY = True

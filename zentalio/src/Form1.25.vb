@@ -228,6 +228,7 @@ Partial Public Class Form1
         For k = 0 To DGVdane.Rows.Count - 1
             ' In Demo mode this check stops after rows 0 and 1.
             If Demo And k > 1 Then Exit For
+            blad = False
 
             ' The order date is required when do_NrZamWym is DBNull or True. OrElse keeps DBNull
             ' from being converted to Boolean. Any date before 2000-01-01 counts as missing.
@@ -267,22 +268,24 @@ Partial Public Class Form1
                     Return False
                 Else
                     fmL.ab("Dla dokumentu: " & DGVdane.Rows(k).Cells("do_NrOryg").Value & " ===> BŁAD: BRAK WSZYSTKICH WYMAGANYCH DANYCH" & Wspolne_RALSAZA.NewLine(1))
+                    ok = False
                 End If
             End If
         Next
 
         ' Validation runs over the rows before any file is generated, so a missing value anywhere
         ' means nothing is produced.
-        If blad Then Return False
+        If Not ok Then Return False
 
         ' A document that fails to load aborts the whole run. Rows already generated earlier in
-        ' this run stay in the list, because the removal step below is never reached.
+        ' this run leave the list first.
         For k = 0 To DGVdane.Rows.Count - 1
             If Demo And k > 1 Then Exit For
             Try
                 gen = OSF.DokManager.WczytajDokument(DGVdane.Rows(k).Cells("do_id_org").Value)
             Catch ex As Exception
                 Wspolne_RALSAZA.blad("Błąd wczytania dokumentu Sferta GT. " + DGVdane.Rows(k).Cells("do_NrOryg").Value + " ID Dokumentu=" + DGVdane.Rows(k).Cells("do_id_org").Value.ToString, ex, Nothing, Nothing)
+                SkasujDokumentyWyslanePoprawnie(DokIdList)
                 Return False
             End Try
             If fmL IsNot Nothing Then
@@ -389,6 +392,7 @@ Partial Public Class Form1
 
         For k = 0 To DGVdane.Rows.Count - 1
             If Demo And k > 1 Then Exit For
+            blad = False
 
             If (IsDBNull(DGVdane.Rows(k).Cells("do_NrZamWym").Value) OrElse DGVdane.Rows(k).Cells("do_NrZamWym").Value) AndAlso (IsDBNull(DGVdane.Rows(k).Cells("do_DataWystZM").Value) OrElse DGVdane.Rows(k).Cells("do_DataWystZM").Value < New Date(2000, 1, 1)) Then
                 DGVdane.CurrentCell = DGVdane.Rows(k).Cells("do_DataWystZM")
@@ -431,17 +435,19 @@ Partial Public Class Form1
                     Return False
                 Else
                     fmL.ab("Dla dokumentu: " & DGVdane.Rows(k).Cells("do_NrOryg").Value & " ===> BŁAD: BRAK WSZYSTKICH WYMAGANYCH DANYCH" & Wspolne_RALSAZA.NewLine(1))
+                    ok = False
                 End If
             End If
         Next
 
-        If blad Then Return False
+        If Not ok Then Return False
         For k = 0 To DGVdane.Rows.Count - 1
             If Demo And k > 1 Then Exit For
             Try
                 gen = OSF.DokManager.WczytajDokument(DGVdane.Rows(k).Cells("do_id_org").Value)
             Catch ex As Exception
                 Wspolne_RALSAZA.blad("Błąd wczytania dokumentu Sferta GT. " + DGVdane.Rows(k).Cells("do_NrOryg").Value + " ID Dokumentu=" + DGVdane.Rows(k).Cells("do_id_org").Value.ToString, ex, Nothing, Nothing)
+                SkasujDokumentyWyslanePoprawnie(DokIdList)
                 Return False
             End Try
             If fmL IsNot Nothing Then

@@ -24,6 +24,7 @@ Partial Public Class Form1
 
             ' In demo mode only the first two rows are checked.
             If Demo And il_rob > 1 Then Exit For
+            wyst_blad = False
 
             ' The order date is required only when do_NrZamWym is DBNull or True. OrElse keeps
             ' CBool from running on DBNull.
@@ -72,21 +73,23 @@ Partial Public Class Form1
                     Return False
                 Else
                     fmL.ab("Dla dokumentu: " & DGVdane.Rows(il_rob).Cells("do_NrOryg").Value & " ===> BŁAD: BRAK WSZYSTKICH WYMAGANYCH DANYCH" & NewLine(1))
+                    wszystko_OK = False
                 End If
             End If
         Next
 
-        If wyst_blad Then Return False
+        If Not wszystko_OK Then Return False
 
         For il_rob = 0 To DGVdane.Rows.Count - 1
             If Demo And il_rob > 1 Then Exit For
 
             ' A document that cannot be loaded ends the whole run. Documents already written in
-            ' this run are then not passed to SkasujDokumentyWyslanePoprawnie.
+            ' this run are first passed to SkasujDokumentyWyslanePoprawnie.
             Try
                 doc = OSF.DokManager.WczytajDokument(DGVdane.Rows(il_rob).Cells("do_id_org").Value)
             Catch ex As Exception
                 blad("Błąd wczytania dokumentu Sferta GT. " + DGVdane.Rows(il_rob).Cells("do_NrOryg").Value + " ID Dokumentu=" + DGVdane.Rows(il_rob).Cells("do_id_org").Value.ToString, ex, Nothing, Nothing)
+                SkasujDokumentyWyslanePoprawnie(id_dokumentow_eksportowanych)
                 Return False
             End Try
 
@@ -168,6 +171,7 @@ Partial Public Class Form1
 
             If Demo And il_rob > 1 Then Exit For
 
+            wyst_blad = False
             ' Both location codes are looked up from do_fiid. The other generators use do_fiidodb
             ' for the second one.
             If String.IsNullOrEmpty(podaj_iln(0, DGVdane.Rows(il_rob).Cells("do_fiid").Value)) Or
@@ -185,12 +189,13 @@ Partial Public Class Form1
                     Return False
                 Else
                     fmL.ab("Dla dokumentu: " & DGVdane.Rows(il_rob).Cells("do_NrOryg").Value & " ===> BŁAD: BRAK WSZYSTKICH WYMAGANYCH DANYCH" & NewLine(1))
+                    wszystko_OK = False
                 End If
             End If
 
         Next
 
-        If wyst_blad Then Return False
+        If Not wszystko_OK Then Return False
 
         For il_rob = 0 To DGVdane.Rows.Count - 1
             If Demo And il_rob > 1 Then Exit For
@@ -199,6 +204,7 @@ Partial Public Class Form1
                 doc = OSF.DokManager.WczytajDokument(DGVdane.Rows(il_rob).Cells("do_id_org").Value)
             Catch ex As Exception
                 blad("Błąd wczytania dokumentu Sferta GT. " + DGVdane.Rows(il_rob).Cells("do_NrOryg").Value + " ID Dokumentu=" + DGVdane.Rows(il_rob).Cells("do_id_org").Value.ToString, ex, Nothing, Nothing)
+                SkasujDokumentyWyslanePoprawnie(id_dokumentow_eksportowanych)
                 Return False
             End Try
 
@@ -271,6 +277,7 @@ Partial Public Class Form1
 
             If Demo And il_rob > 1 Then Exit For
 
+            wyst_blad = False
             If IsDBNull(DGVdane.Rows(il_rob).Cells("do_DataWystZM").Value) Then
                 DGVdane.CurrentCell = DGVdane.Rows(il_rob).Cells("do_DataWystZM")
                 CellToolTip = DGVdane.Rows(il_rob).Cells("do_DataWystZM")
@@ -301,12 +308,13 @@ Partial Public Class Form1
                     Return False
                 Else
                     fmL.ab("Dla dokumentu: " & DGVdane.Rows(il_rob).Cells("do_NrOryg").Value & " ===> BŁAD: BRAK WSZYSTKICH WYMAGANYCH DANYCH" & NewLine(1))
+                    wszystko_OK = False
                 End If
             End If
 
         Next
 
-        If wyst_blad Then Return False
+        If Not wszystko_OK Then Return False
 
         For il_rob = 0 To DGVdane.Rows.Count - 1
             If Demo And il_rob > 1 Then Exit For
@@ -315,6 +323,7 @@ Partial Public Class Form1
                 doc = OSF.DokManager.WczytajDokument(DGVdane.Rows(il_rob).Cells("do_id_org").Value)
             Catch ex As Exception
                 blad("Błąd wczytania dokumentu Sferta GT. " + DGVdane.Rows(il_rob).Cells("do_NrOryg").Value + " ID Dokumentu=" + DGVdane.Rows(il_rob).Cells("do_id_org").Value.ToString, ex, Nothing, Nothing)
+                SkasujDokumentyWyslanePoprawnie(id_dokumentow_eksportowanych)
                 Return False
             End Try
 

@@ -86,9 +86,10 @@ Partial Public Class Form1
                         PoziomCenyZam = -1
                     End If
                 Else
-                    ' Returning here skips the row removal, the file handling and the warehouse
-                    ' restore at the end of the function.
+                    ' Returning here skips the file handling at the end of the function. The
+                    ' documents saved so far leave the list first.
                     blad("Zniknął kontrahent Zamawiający dla tego zamówienia !!!", Nothing, Nothing, Nothing)
+                    For Each i As Integer In ListaIDkontrahent : DTdokumenty.Select("do_id = " & i)(0).Delete() : For Each r As DataRow In DTpozycje.Select("ob_doid = " & i) : DTpozycje.Rows.Remove(r) : Next : Next
                     Return False
                 End If
                 ' --------------------------------------------------------
@@ -194,6 +195,9 @@ Partial Public Class Form1
                 ' -----------------------------------
             Catch ex As Exception
                 blad("Błąd przenoszenia danych nagłówka do Subiekt GT. Dokument " & nr_oryg, ex, Nothing, Nothing)
+                If Not DocZK Is Nothing Then DocZK.Zamknij() : Marshal.ReleaseComObject(DocZK)
+                If IdMagSF <> OSF.MagazynId Then OSF.UstawMagazyn(IdMagSF)
+                For Each i As Integer In ListaIDkontrahent : DTdokumenty.Select("do_id = " & i)(0).Delete() : For Each r As DataRow In DTpozycje.Select("ob_doid = " & i) : DTpozycje.Rows.Remove(r) : Next : Next
                 Return False
             End Try
             ' --------------------------------------------------------
@@ -244,9 +248,13 @@ Partial Public Class Form1
                             row_poz("ob_twid") = -1
                         End If
                     Catch ex As Exception
-                        ' A line error returns at once. DocZK is neither saved nor closed here,
-                        ' and the cleanup at the end of the function is skipped.
+                        ' A line error returns at once. DocZK is closed unsaved, the warehouse
+                        ' restored and the documents saved so far leave the list; the file
+                        ' handling at the end of the function is skipped.
                         blad("Błąd przenoszenia danych pozycji do Subiekt GT. Dokument " + row("do_NrOryg"), ex, Nothing, Nothing)
+                        If Not DocZK Is Nothing Then DocZK.Zamknij() : Marshal.ReleaseComObject(DocZK)
+                        If IdMagSF <> OSF.MagazynId Then OSF.UstawMagazyn(IdMagSF)
+                        For Each i As Integer In ListaIDkontrahent : DTdokumenty.Select("do_id = " & i)(0).Delete() : For Each r As DataRow In DTpozycje.Select("ob_doid = " & i) : DTpozycje.Rows.Remove(r) : Next : Next
                         Return False
                     End Try
                     ' ------------------------------------------------------------
@@ -357,6 +365,7 @@ Partial Public Class Form1
                     ' DocZK is reused for the next document, so each one is closed and its COM
                     ' reference released here.
                     Marshal.ReleaseComObject(DocZK)
+                    DocZK = Nothing
                 End If
                 ListaIDkontrahent.Add(CInt(row("do_id")))
             Catch ex As Exception

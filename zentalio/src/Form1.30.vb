@@ -121,6 +121,8 @@ Partial Public Class Form1
                     End If
                 Else
                     blad("Zniknął kontrahent sprzedający dla tej korekty !!!", Nothing, Nothing, Nothing)
+                    If oldMagId <> OSF.MagazynId Then OSF.UstawMagazyn(oldMagId)
+                    For Each VBled As Integer In lbledVoid : DTdokumenty.Select("do_id = " & VBled)(0).Delete() : Next
                     Return False
                 End If
 
@@ -178,8 +180,12 @@ Partial Public Class Form1
                 ilerazy = CInt(rowD.Item("do_id"))
 
             Catch ex As Exception
-                ' Any header error ends the whole run with False.
+                ' Any header error ends the whole run with False, after the open document is
+                ' closed, the warehouse restored and the documents saved so far leave the list.
                 blad("Błąd przenoszenia danych nagłówka do Subiekt GT. Dokument " + rowD.Item("do_NrOryg"), ex, Nothing, Nothing)
+                If xsSuDokument IsNot Nothing Then xsSuDokument.Zamknij() : Marshal.ReleaseComObject(xsSuDokument)
+                If oldMagId <> OSF.MagazynId Then OSF.UstawMagazyn(oldMagId)
+                For Each VBled As Integer In lbledVoid : DTdokumenty.Select("do_id = " & VBled)(0).Delete() : Next
                 Return False
             End Try
             Try
@@ -253,11 +259,13 @@ Partial Public Class Form1
                             Else
                                 ' When a reason is required and none was found or added, the
                                 ' document is closed and released. The whole run then ends with
-                                ' False, and documents saved earlier stay saved.
+                                ' False, and documents saved earlier stay saved and leave the list.
                                 If bPodmiotKFZWymagaPrzyczyny Then
                                     blad("Nie udało się wyszukać/dodać przyczyny korekty. Zapisanie dokumentu nie będzie możliwe", Nothing, Nothing, Nothing)
                                     xsSuDokument.Zamknij()
                                     Marshal.ReleaseComObject(xsSuDokument)
+                                    If oldMagId <> OSF.MagazynId Then OSF.UstawMagazyn(oldMagId)
+                                    For Each VBled As Integer In lbledVoid : DTdokumenty.Select("do_id = " & VBled)(0).Delete() : Next
                                     Return False
                                 End If
                             End If
@@ -334,8 +342,12 @@ Partial Public Class Form1
 
                     Catch ex As Exception
 
-                        ' Any item error ends the whole run with False.
+                        ' Any item error ends the whole run with False, after the same cleanup as
+                        ' a header error.
                         blad("Błąd przenoszenia danych pozycji do Subiekt GT. Dokument " + rowD.Item("do_NrOryg"), ex, Nothing, Nothing)
+                        If xsSuDokument IsNot Nothing Then xsSuDokument.Zamknij() : Marshal.ReleaseComObject(xsSuDokument)
+                        If oldMagId <> OSF.MagazynId Then OSF.UstawMagazyn(oldMagId)
+                        For Each VBled As Integer In lbledVoid : DTdokumenty.Select("do_id = " & VBled)(0).Delete() : Next
 
                         Return False
                     End Try
@@ -447,6 +459,7 @@ Partial Public Class Form1
                 If Not xsSuDokument Is Nothing Then
                     xsSuDokument.Zamknij()
                     Marshal.ReleaseComObject(xsSuDokument)
+                    xsSuDokument = Nothing
                 End If
 
                 If CzyWartoscijest = 1 Then

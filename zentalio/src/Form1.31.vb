@@ -104,6 +104,8 @@ Partial Public Class Form1
                                                 "kh_Cena", "Bład sprawdzania poziomu ceny kontrahenta") Then SubWa = -1
                 Else
                     blad("Zniknął kontrahent sprzedający dla tej faktury !!!")
+                    If IdMag <> OSF.MagazynId() Then OSF.UstawMagazyn(IdMag)
+                    For Each idDoUsuwu As Integer In ListaDokDoVremove : DTdokumenty.Select("do_id = " & idDoUsuwu)(0).Delete() : Next
                     GenFZGT_Sfera = False
                     Exit Function
                 End If
@@ -155,6 +157,9 @@ Partial Public Class Form1
                 End If
             Catch ex As Exception
                 blad("Błąd przenoszenia danych nagłówka do Subiekt GT. Dokument " + DR("do_NrOryg"), ex)
+                If GtDok IsNot Nothing Then GtDok.Zamknij() : Marshal.ReleaseComObject(GtDok)
+                If IdMag <> OSF.MagazynId() Then OSF.UstawMagazyn(IdMag)
+                For Each idDoUsuwu As Integer In ListaDokDoVremove : DTdokumenty.Select("do_id = " & idDoUsuwu)(0).Delete() : Next
 
                 GenFZGT_Sfera = False
                 Exit Function
@@ -263,6 +268,9 @@ Partial Public Class Form1
                         End If
                     Catch ex As Exception
                         blad("Błąd przenoszenia danych pozycji do Subiekt GT. Dokument " + DR("do_NrOryg"), ex)
+                        If GtDok IsNot Nothing Then GtDok.Zamknij() : Marshal.ReleaseComObject(GtDok)
+                        If IdMag <> OSF.MagazynId() Then OSF.UstawMagazyn(IdMag)
+                        For Each idDoUsuwu As Integer In ListaDokDoVremove : DTdokumenty.Select("do_id = " & idDoUsuwu)(0).Delete() : Next
                         GenFZGT_Sfera = False
                         Exit Function
                     End Try
@@ -280,6 +288,7 @@ Partial Public Class Form1
                 ' *** Dodanie pozycji VAT wg podanych w ECOD GT wartości ***
                 Dim nEGTVat As Decimal
 
+                CzyRozneWartoscVAT = False
                 For Each DR_sVAT As DataRow In DTsVat.Rows
                     If DR_sVAT("vt_doid") = ile_d Then
                         Dim SuVatID As Integer
@@ -348,6 +357,7 @@ Partial Public Class Form1
                 If GtDok IsNot Nothing Then
                     GtDok.Zamknij()
                     Marshal.ReleaseComObject(GtDok)
+                    GtDok = Nothing
                 End If
                 ' The document id is recorded only after Zapisz succeeds, which is what keeps
                 ' failed documents in DTdokumenty.

@@ -91,10 +91,9 @@ Partial Public Class Form1
 
         If EdiFact.WczytajPlik(plik) Then
 
-            ' AndAlso short-circuits: once one document returns False, the later documents in the
-            ' same file are not loaded.
+            ' Every document in the file is loaded, also after one returns False.
             For Each EdifDok As cEdiFact.cEdiDocument In EdiFact.EdiDocuments
-                dodano = dodano AndAlso DodajZK_EdiFact(EdifDok)
+                dodano = DodajZK_EdiFact(EdifDok) AndAlso dodano
             Next
 
             ' The full path is queued for deletion once processing is finished.

@@ -202,7 +202,7 @@ Partial Public Class Form1
                     'PozycjeZK:
                     If cAwiz.IdZamLog > 0 Then
                         ' Order lines are loaded only to be shown in the check dialog.
-                        sql_select(True, dtSuma, "SELECT *, CAST ((glg_iParam2/10000) as money) as IloscM FROM " & LogZKFS.LogTableName & " WHERE glg_Rodzaj=216 AND glg_DokId=" & cAwiz.IdZamLog.ToString, "Błąd odczytu mapowań towarów z zamówienia")
+                        sql_select(True, dtSuma, "SELECT *, CAST ((glg_iParam2/10000.0) as money) as IloscM FROM " & LogZKFS.LogTableName & " WHERE glg_Rodzaj=216 AND glg_DokId=" & cAwiz.IdZamLog.ToString, "Błąd odczytu mapowań towarów z zamówienia")
 
                     End If
                     Dim cUseAw As Boolean = False

@@ -160,6 +160,7 @@ Public Class cEdiFact
         _WynikBleduWczytania = ""
         _EDIFileNumber = ""
         _UNB = Nothing
+        _EdiDocuments.Clear()
         _Poprawny = False
         _DokEdiFact = WczytajPlikDoListy(NazwaPliku)
         If DokEdiFact.Count > 0 Then
@@ -1210,7 +1211,7 @@ Public Class cEdiFact
                                 Case "PAI"
                                     If cKom.Elementy(0).Opcje.Count > 1 Then
                                         _PlatnoscForma = 42
-                                        If Not Integer.TryParse(cKom.Elementy(0).Opcje(2), _PlatnoscForma) Then _PlatnoscForma = 42
+                                        If cKom.Elementy(0).Opcje.Count < 3 OrElse Not Integer.TryParse(cKom.Elementy(0).Opcje(2), _PlatnoscForma) Then _PlatnoscForma = 42
                                     End If
                                     Sekcja = -1
                                 Case "CUX"
